@@ -218,7 +218,6 @@ Partial Public Class swglobals
         Return sAppointmentId
 
     End Function
-    Public Declare Auto Function SetParent Lib "user32.dll" (ByVal hwndchild As IntPtr, ByVal hwndparent As IntPtr) As Integer
 
     ''' <summary>
     ''' Appends without clearing, so gTabColors must already be created, and a second call

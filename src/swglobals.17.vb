@@ -2,10 +2,6 @@ Imports System.Data.SqlClient
 Imports melralin.solutions.swdbhelper
 
 Partial Public Class swglobals
-    ''' <summary>
-    ''' Windows message that turns a control's repainting off and back on.
-    ''' </summary>
-    Public Const WM_SETREDRAW As Integer = &HB
 
     'Select a signature image for a provider, and return the image and the first and last name
     'of the provider obtained from the provider table.

@@ -17,17 +17,6 @@ Public Class swglobals
     Public Const DBUserId As String = "sa"
     Public Const DBPassword As String = "<db-password>"
 
-    Public Enum DataType
-        DT_Number = 1
-        DT_String = 2
-    End Enum
-
-    Public Enum AdditionalDetailsType
-        DetailsNone = 0
-        DetailsType1 = 1
-        DetailsType2 = 2
-        DetailsType3 = 3
-    End Enum
 
     Public Const DT_String As Integer = 1
     Public Const DT_Number As Integer = 2
@@ -188,93 +177,6 @@ Public Class swglobals
     Public Shared gCheckedColor3 As Color = Color.FromArgb(255, 224, 192)
     Public Shared gGradientLinearMode1 As System.Drawing.Drawing2D.LinearGradientMode = System.Drawing.Drawing2D.LinearGradientMode.Vertical
 
-    Public Structure structComboBoxValues
-        Public sCodeValue() As String
-        Public nCodeValue() As Integer
-        Public Description() As String
-    End Structure
-
-    Public Structure structDailyLiving
-        Public ScreenId As Integer
-        Public sStatement1 As String
-        Public sStatement2 As String
-        Public sStatement3 As String
-        Public sStatement4 As String
-        Public sStatement5 As String
-        Public sStatement6 As String
-    End Structure
-
-    Public Structure structPatientCompliants
-        Public ImageAreaId As Integer
-        Public ComplaintId As Integer
-        Public SequenceNo As Integer
-        Public FullText As String
-        Public FullTextNoNewline As String
-        Public ComplaintOriginalArea As String
-        Public ComplaintArea As String
-        Public Print1ComplaintArea As String
-        Public ComplaintAreaPrint2 As String
-        Public ComplaintAreaPrint3 As String
-        Public Onset As DateTime
-        Public OnsetAtAccident As String
-        Public OnsetAfterAccident As String
-        Public Location As String
-        Public Severity As String
-        Public Frequency As String
-        Public PainLevel As String
-        Public PainType As String
-        Public NewCondition As String
-        Public BodySide As String
-        Public FeelingToday As String
-        Public AssessmentToday As String
-        Public AreaDescription As String
-        Public OverallComments As String
-        Public OnsetComments As String
-        Public PallativeComments As String
-        Public ProvocativeComments As String
-        Public QualityComments As String
-        Public RadiatingComments As String
-        Public SideEffectsComments As String
-        Public SpecificsComments As String
-        Public TimingComments As String
-        Public DetailsAvailable As Boolean
-        Public OnsetComment As String
-        Public PallativeComment As String
-        Public ProvocativeComment As String
-        Public QualityComment As String
-        Public RadiatingComment As String
-        Public SideEffectsComment As String
-        Public SpecificsComment As String
-        Public TimingComment As String
-        Public PallativeList As String
-        Public ProvocativeList As String
-        Public QualityList As String
-        Public RadiatingList As String
-        Public SideEffectsList As String
-        Public SpecificsList As String
-        Public TimingList As String
-        Public PallativePrint1 As String
-        Public ProvocativePrint1 As String
-        Public QualityPrint1 As String
-        Public RadiatingPrint1 As String
-        Public SideEffectsPrint1 As String
-        Public SpecificsPrint1 As String
-        Public TimingPrint1 As String
-        Public PallativePrint2 As String
-        Public ProvocativePrint2 As String
-        Public QualityPrint2 As String
-        Public RadiatingPrint2 As String
-        Public SideEffectsPrint2 As String
-        Public SpecificsPrint2 As String
-        Public TimingPrint2 As String
-        Public PallativePrint3 As String
-        Public ProvocativePrint3 As String
-        Public QualityPrint3 As String
-        Public RadiatingPrint3 As String
-        Public SideEffectsPrint3 As String
-        Public SpecificsPrint3 As String
-        Public TimingPrint3 As String
-    End Structure
 
     Public Shared Function sNullToEmpty(ByVal Value As Object) As String
 

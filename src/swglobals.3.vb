@@ -10,11 +10,6 @@ Imports C1.Win.C1FlexGrid
 
 Partial Public Class swglobals
 
-    ''' <summary>
-    ''' Besides its name, this value (11) is used as the slot number for the color scheme list
-    ''' in LoadComboBoxValues.
-    ''' </summary>
-    Public Const WM_SETREDRAW As Integer = &HB
 
     ''' <summary>
     ''' Fills each ComboBoxValues slot from its own table. Each slot number is the key other
@@ -886,9 +881,9 @@ Partial Public Class swglobals
         ' Clears all three parallel lists together so the reload starts from no entries. They
         ' must already exist, since .Clear is called on them.
         With ComboBoxValues(DataTypeChosen)
-            .Description.Clear()
-            .nCodeValue.Clear()
-            .sCodeValue.Clear()
+            .Description.Clear(.Description, 0, .Description.Length)
+            .nCodeValue.Clear(.nCodeValue, 0, .nCodeValue.Length)
+            .sCodeValue.Clear(.sCodeValue, 0, .sCodeValue.Length)
         End With
         SelectComboBoxValuesWhere(DataTypeChosen, "categories", FieldNameClause, MasterTableName, DataType.DT_Number, SortBy, "cat_type = 'Phrases'", "sequence_no")
     End Sub
@@ -928,9 +923,9 @@ Partial Public Class swglobals
         ' All three parallel lists of slot 23 are emptied together, so the reload starts from
         ' no entries. They must already exist, because .Clear is called on them.
         With ComboBoxValues(DataTypeChosen)
-            .Description.Clear()
-            .nCodeValue.Clear()
-            .sCodeValue.Clear()
+            .Description.Clear(.Description, 0, .Description.Length)
+            .nCodeValue.Clear(.nCodeValue, 0, .nCodeValue.Length)
+            .sCodeValue.Clear(.sCodeValue, 0, .sCodeValue.Length)
         End With
 
         ' Each field is then set to a new zero-length array, so slot 23 holds empty lists
@@ -960,9 +955,9 @@ Partial Public Class swglobals
         MasterTableName = "medication"
         SortBy = "medication"
         With ComboBoxValues(DataTypeChosen)
-            .Description.Clear()
-            .nCodeValue.Clear()
-            .sCodeValue.Clear()
+            .Description.Clear(.Description, 0, .Description.Length)
+            .nCodeValue.Clear(.nCodeValue, 0, .nCodeValue.Length)
+            .sCodeValue.Clear(.sCodeValue, 0, .sCodeValue.Length)
         End With
         SelectComboBoxValues(DataTypeChosen, "patient_medications", FieldNameClause, MasterTableName, DataType.DT_String, SortBy)
     End Sub
@@ -982,9 +977,9 @@ Partial Public Class swglobals
         MasterTableName = "test_name"
         SortBy = "test_name"
         With ComboBoxValues(DataTypeChosen)
-            .Description.Clear()
-            .nCodeValue.Clear()
-            .sCodeValue.Clear()
+            .Description.Clear(.Description, 0, .Description.Length)
+            .nCodeValue.Clear(.nCodeValue, 0, .nCodeValue.Length)
+            .sCodeValue.Clear(.sCodeValue, 0, .sCodeValue.Length)
         End With
         SelectComboBoxValues(DataTypeChosen, "patient_lab_results", FieldNameClause, MasterTableName, DataType.DT_String, SortBy)
     End Sub
@@ -1001,9 +996,9 @@ Partial Public Class swglobals
         MasterTableName = "name"
         SortBy = "name"
         With ComboBoxValues(DataTypeChosen)
-            .Description.Clear()
-            .nCodeValue.Clear()
-            .sCodeValue.Clear()
+            .Description.Clear(.Description, 0, .Description.Length)
+            .nCodeValue.Clear(.nCodeValue, 0, .nCodeValue.Length)
+            .sCodeValue.Clear(.sCodeValue, 0, .sCodeValue.Length)
         End With
         SelectComboBoxValuesWhere(DataTypeChosen, "clinical_decisions", FieldNameClause, MasterTableName, DataType.DT_Number, SortBy, " status = 'Active' and rule_type='Reminder' ", "name")
     End Sub

@@ -23,9 +23,9 @@ Partial Public Class swglobals
 
         ' Slot 41 of ComboBoxValues must already exist. The lists are cleared so the reload starts
         ' from empty.
-        ComboBoxValues(nCol).Description.Clear()
-        ComboBoxValues(nCol).nCodeValue.Clear()
-        ComboBoxValues(nCol).sCodeValue.Clear()
+        ComboBoxValues(nCol).Description.Clear(ComboBoxValues(nCol).Description, 0, ComboBoxValues(nCol).Description.Length)
+        ComboBoxValues(nCol).nCodeValue.Clear(ComboBoxValues(nCol).nCodeValue, 0, ComboBoxValues(nCol).nCodeValue.Length)
+        ComboBoxValues(nCol).sCodeValue.Clear(ComboBoxValues(nCol).sCodeValue, 0, ComboBoxValues(nCol).sCodeValue.Length)
 
         SelectComboBoxValuesWhere(nCol, sTableName, sChildColName, sParentColNames, DataType.DT_Number, sDescriptionColNames, " patient_id = 0 ", "create_dt desc")
     End Sub
@@ -58,9 +58,9 @@ Partial Public Class swglobals
         sTableName = "patient_orders"
 
         ' Slot 42 of ComboBoxValues must already exist.
-        ComboBoxValues(nCol).Description.Clear()
-        ComboBoxValues(nCol).nCodeValue.Clear()
-        ComboBoxValues(nCol).sCodeValue.Clear()
+        ComboBoxValues(nCol).Description.Clear(ComboBoxValues(nCol).Description, 0, ComboBoxValues(nCol).Description.Length)
+        ComboBoxValues(nCol).nCodeValue.Clear(ComboBoxValues(nCol).nCodeValue, 0, ComboBoxValues(nCol).nCodeValue.Length)
+        ComboBoxValues(nCol).sCodeValue.Clear(ComboBoxValues(nCol).sCodeValue, 0, ComboBoxValues(nCol).sCodeValue.Length)
 
         SelectComboBoxValuesWhere(nCol, sTableName, sChildColName, sParentColNames, DataType.DT_Number, sDescriptionColNames, " and patient_order_id = " & PatientOrderId, "description")
     End Sub
@@ -79,9 +79,9 @@ Partial Public Class swglobals
         sTableName = "patient_medication_allergy"
 
         ' Slot 43 of ComboBoxValues must already exist.
-        ComboBoxValues(nCol).Description.Clear()
-        ComboBoxValues(nCol).nCodeValue.Clear()
-        ComboBoxValues(nCol).sCodeValue.Clear()
+        ComboBoxValues(nCol).Description.Clear(ComboBoxValues(nCol).Description, 0, ComboBoxValues(nCol).Description.Length)
+        ComboBoxValues(nCol).nCodeValue.Clear(ComboBoxValues(nCol).nCodeValue, 0, ComboBoxValues(nCol).nCodeValue.Length)
+        ComboBoxValues(nCol).sCodeValue.Clear(ComboBoxValues(nCol).sCodeValue, 0, ComboBoxValues(nCol).sCodeValue.Length)
 
         SelectComboBoxValuesWhere(nCol, sTableName, sChildColName, sParentColNames, DataType.DT_String, sDescriptionColNames, "", "medication")
     End Sub

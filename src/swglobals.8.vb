@@ -11,7 +11,6 @@ Partial Public Class swglobals
 
     ' Open dbase ONLY once when application starts, and again after switch mode change.
 
-    Public Const TTM_SETTIPBKCOLOR As Int32 = &H413
 
     ''' <summary>
     ''' Builds a one-entry treatment description from the given fields, as RTF when Style is 1. An

@@ -17,18 +17,6 @@ Imports melralin.solutions.swdbhelper
 
 Partial Public Class swglobals
 
-    Public Const WM_SETREDRAW As Integer = &HB
-    ''' <summary>
-    ''' This is the GDI raster operation that copies the source pixels unchanged into the
-    ''' destination.
-    ''' </summary>
-    Public Const SRCCOPY As Integer = 13369376
-
-    Declare Auto Function BitBlt Lib "gdi32.dll" (ByVal hDestDC As IntPtr, ByVal x As Int32, ByVal y As Int32, ByVal nWidth As Int32, ByVal nHeight As Int32, ByVal hSrcDC As IntPtr, ByVal xSrc As Int32, ByVal ySrc As Int32, ByVal dwRop As Int32) As Int32
-
-    Declare Auto Function GetDC Lib "user32.dll" (ByVal hwnd As IntPtr) As IntPtr
-
-    Declare Auto Function ReleaseDC Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal hdc As IntPtr) As Int32
 
     ''' <summary>
     ''' Returns one structPatientCompliants per complaint row, ordered by sequence_no, or an
