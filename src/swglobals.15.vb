@@ -434,8 +434,8 @@ Partial Public Class swglobals
             ' ReadElementContentAsString throw.
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            ' Removes the newline AppendLine added, along with any CRLF inside the value itself.
-            outputValue = Replace(outputValue, vbCrLf, "")
+            ' Removes the newline AppendLine added, along with any such newline inside the value itself.
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             ' On failure the user sees a modal message box and the caller gets "", the same as for
@@ -459,7 +459,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("APPROVALCODE")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             MsgBox("Error on getting approval code.")
@@ -477,7 +477,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("ACCOUNT")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             MsgBox("Error on getting account number.")
@@ -495,7 +495,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("ACCOUNTTYPE")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             MsgBox("Error on getting account type.")
@@ -516,7 +516,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("APPROVEDAMOUNT")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             MsgBox("Error on getting approved amount.")
@@ -534,7 +534,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("XCTRANSACTIONID")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             MsgBox("Error on getting xc transaction id.")
@@ -552,7 +552,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("RESULT")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
             MsgBox("Error on getting result of transaction (SUCCESS or DECLINE).")
@@ -572,7 +572,7 @@ Partial Public Class swglobals
             reader.ReadToFollowing("DESCRIPTION")
             returnValue.AppendLine(reader.ReadElementContentAsString())
             outputValue = returnValue.ToString()
-            outputValue = Replace(outputValue, vbCrLf, "")
+            outputValue = Replace(outputValue, Environment.NewLine, "")
             reader = XmlReader.Create(New StringReader(result))
         Catch
 

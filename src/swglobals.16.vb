@@ -20,9 +20,9 @@ Partial Public Class swglobals
 
 			GetBalance = aSb.ToString()
 
-			' AppendLine added a trailing CrLf, and this removes it along with any CrLf inside the
+			' AppendLine added a trailing newline, and this removes it along with any newline inside the
 			' value.
-			GetBalance = Replace(GetBalance, vbCrLf, "")
+			GetBalance = Replace(GetBalance, Environment.NewLine, "")
 
 			reader = System.Xml.XmlReader.Create(New System.IO.StringReader(result))
 		Catch

@@ -481,7 +481,7 @@ Partial Public Class swglobals
         'Status valueSet used for Problem, Medication, Allergy, Procedure
         l_intCtr = 68
         a_strInput(0) = "Aborted" : a_strInput(1) = "Active" : a_strInput(2) = "Cancelled" : a_strInput(3) = "Completed"
-        a_strInput(4) = "Held" : a_strInput(5) = "Suspended" : a_strInput(5) = "Mistake"
+        a_strInput(4) = "Held" : a_strInput(5) = "Suspended" : a_strInput(6) = "Mistake"
         LoadComboBoxStaticArray(l_intCtr, a_strInput, DataType.DT_String)
         a_strInput.Clear(a_strInput, 0, a_strInput.Length)
 
