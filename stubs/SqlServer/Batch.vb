@@ -67,9 +67,11 @@ Friend Class Batch
             Next
         Catch ex As ReturnException
         Catch ex As BatchException
+            Console.Error.WriteLine("Error " & ex.Number & ": " & ex.Message & " in: " & sql)
             _out.ErrorToken(ex.Number, ex.Message, ServerName)
             _out.Done(_doneToken, &H2 Or &H1, 0, 0)
         Catch ex As PostgresException
+            Console.Error.WriteLine("Error: " & ex.MessageText & " in: " & sql)
             _out.ErrorToken(50000, ex.MessageText, ServerName)
             _out.Done(_doneToken, &H2 Or &H1, 0, 0)
         End Try
