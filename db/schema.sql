@@ -20,9 +20,11 @@ CREATE TABLE providers (provider_id integer PRIMARY KEY, last_name varchar(50), 
   rcopia_user_id varchar(50), signature_image image, signature_file varchar(255), signature_text varchar(255));
 CREATE TABLE office_provider_mapping (office_id integer, provider_id integer, sequence_no integer);
 CREATE TABLE offices (office_id integer PRIMARY KEY, name varchar(100), address1 varchar(100));
+CREATE TABLE license_info (license_key varchar(100));
 CREATE TABLE insurance (insurance_id integer PRIMARY KEY, name varchar(100), state varchar(10), address1 varchar(100), status varchar(20));
 CREATE TABLE patient (patient_id integer PRIMARY KEY, last_name varchar(50), first_name varchar(50), referral varchar(1),
-  company_name varchar(100), contact_type varchar(50), phone_1 varchar(30), date_of_birth datetime);
+  company_name varchar(100), contact_type varchar(50), phone_1 varchar(30), date_of_birth datetime, sex varchar(10), race varchar(100),
+  ethnicity_id integer, language_id integer);
 CREATE TABLE workflows (wf_id integer PRIMARY KEY, name varchar(100));
 CREATE TABLE workflow_items (screen_id integer, name varchar(100));
 CREATE TABLE security (security_id integer PRIMARY KEY, name varchar(100));
@@ -51,7 +53,9 @@ CREATE TABLE language (language_id integer PRIMARY KEY, description varchar(100)
 CREATE TABLE external_entities (facility_id integer PRIMARY KEY, facility_name varchar(100));
 CREATE TABLE education (education_id integer PRIMARY KEY, description varchar(255), status varchar(20), external_source varchar(1),
   launch_path varchar(255), append_to_url varchar(255));
-CREATE TABLE clinical_decisions (decision_id integer PRIMARY KEY, name varchar(100), status varchar(20), rule_type varchar(20), decision_sql text);
+CREATE TABLE clinical_decisions (decision_id integer PRIMARY KEY, name varchar(100), status varchar(20), rule_type varchar(20), decision_sql text,
+  sex varchar(10), age_condition varchar(50), age_begin integer, age_end integer, race varchar(100), ethnicity_id integer, language_id integer,
+  description varchar(255), from_date varchar(20), to_date varchar(20), include_dates varchar(1));
 CREATE TABLE patient_orders (patient_order_id integer PRIMARY KEY, patient_id integer, order_type varchar(50), create_dt datetime);
 CREATE TABLE patient_orders_detail (patient_order_id integer, order_id integer, patient_id integer);
 CREATE TABLE orders (order_id integer PRIMARY KEY, description varchar(100));
@@ -86,3 +90,23 @@ CREATE TABLE referral_source (source_id integer PRIMARY KEY, description varchar
 CREATE TABLE clearinghouses (clearinghouse_id integer PRIMARY KEY, clearinghouse_name varchar(100), status varchar(20));
 CREATE TABLE allowed_profiles (allowed_profile_id integer PRIMARY KEY, description varchar(100), status varchar(20));
 CREATE TABLE labels (label_id integer PRIMARY KEY, description varchar(100));
+
+-- Clinical decision alerts
+CREATE TABLE clinical_decisions_status (status_id integer PRIMARY KEY, decision_id integer, patient_id integer, viewed varchar(1), dismissed varchar(1));
+CREATE TABLE clinical_decisions_conditions (decision_id integer, diagnosis_code_id integer);
+CREATE TABLE clinical_decisions_medications (decision_id integer, medication varchar(255));
+CREATE TABLE clinical_decisions_laboratory (decision_id integer, test_name varchar(100), measure varchar(5), value numeric(12,2), and_or varchar(3));
+CREATE TABLE clinical_decisions_assign (decision_id integer, security_id integer);
+
+-- Claims, payments and memberships
+CREATE TABLE billing_settings (close_claims_when_ins_zero varchar(3));
+CREATE TABLE patient_claims (claim_id integer PRIMARY KEY, patient_id integer, total_amt numeric(12,2), status varchar(20), paid_dt datetime,
+  ins_balance numeric(12,2), ins_payments numeric(12,2), pat_balance numeric(12,2), pat_payments numeric(12,2), balance numeric(12,2),
+  payments numeric(12,2), adjust_writeoff numeric(12,2), writeoff numeric(12,2));
+CREATE TABLE patient_claims_payments (claim_id integer, payment_id integer);
+CREATE TABLE patient_claims_status (claim_id integer, status varchar(20), create_employee_id integer, create_dt datetime);
+CREATE TABLE patient_payment_detail (payment_id integer, ins_payments numeric(12,2), ins_balance numeric(12,2), pat_payments numeric(12,2),
+  pat_balance numeric(12,2), adjust_writeoff numeric(12,2), writeoff numeric(12,2));
+CREATE TABLE patient_membership_bill (patient_membership_bill_id integer PRIMARY KEY, patient_membership_id integer, amt_due numeric(12,2),
+  date_due datetime, status varchar(20), xc_account_id varchar(50), account varchar(50), account_type varchar(50), amt_due_next numeric(12,2),
+  next_bill_generated varchar(1));

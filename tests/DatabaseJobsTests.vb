@@ -32,3 +32,99 @@ Public Class ComboBoxTests
     End Sub
 
 End Class
+
+Public Class ClinicalTests
+
+    <Fact>
+    Public Sub J13_NoKnownMedicationsPlaceholder()
+        Clear("patient_medications")
+        Const placeholder As String = "select status from patient_medications where patient_id = 5 and medication = 'No Known Medications'"
+        swglobals.FixNoKnowMedications(5)
+        Assert.Equal("Active", Scalar(placeholder))
+        Assert.Equal(1, Scalar("select medications_id from patient_medications where patient_id = 5"))
+        Exec("insert into patient_medications (patient_id, medications_id, medication, status) values (5, 2, 'Ibuprofen', 'Active')")
+        swglobals.FixNoKnowMedications(5)
+        Assert.Equal("InActive", Scalar(placeholder))
+        Assert.Equal(#1/1/2000#, Scalar("select closed_dt from patient_medications where patient_id = 5 and medication = 'No Known Medications'"))
+    End Sub
+
+    <Fact>
+    Public Sub J12_AgeRuleMatchesOnlyPatientsInRange()
+        Clear("clinical_decisions", "clinical_decisions_status", "clinical_decisions_conditions", "clinical_decisions_medications", "clinical_decisions_laboratory", "clinical_decisions_assign", "patient")
+        Exec("insert into clinical_decisions (decision_id, name, status, rule_type, age_condition, age_begin, age_end) values (3, 'Seniors', 'Active', 'Decision', 'Between', 65, 120)")
+        Exec("insert into patient (patient_id, last_name, first_name, date_of_birth) values (1, 'Old', 'Al', '1/2/1940')")
+        Exec("insert into patient (patient_id, last_name, first_name, date_of_birth) values (2, 'Young', 'Bea', '6/1/2000')")
+        swglobals.gnCurrentPatientId = 2
+        Assert.Empty(swglobals.RunClinicalDecisions(2))
+        swglobals.gnCurrentPatientId = 1
+        Assert.Equal(New Object() {"3"}, swglobals.RunClinicalDecisions(1).ToArray())
+        Assert.Equal("N", Scalar("select dismissed from clinical_decisions_status where patient_id = 1 and decision_id = 3"))
+    End Sub
+
+    <Fact>
+    Public Sub J27_ServerTimeAsHoursMinutesSeconds()
+        Connect()
+        swglobals.gTimeOffset = 0
+        Dim serverTime As String = swglobals.GetServerTime()
+        Assert.Matches("^\d\d:\d\d:\d\d$", serverTime)
+        Assert.True(Math.Abs((Date.Parse(serverTime) - Date.Parse(Now.ToString("HH:mm:ss"))).TotalSeconds) < 5)
+    End Sub
+
+End Class
+
+Public Class BillingTests
+
+    <Fact>
+    Public Sub J16_PaidClaimSettlesAndUnpaidStaysOpen()
+        Clear("billing_settings", "patient_claims", "patient_claims_payments", "patient_payment_detail", "patient_claims_status")
+        Exec("insert into patient_claims (claim_id, total_amt, status) values (1, 200, 'Open')")
+        Exec("insert into patient_claims (claim_id, total_amt, status) values (2, 100, 'Open')")
+        Exec("insert into patient_claims_payments (claim_id, payment_id) values (1, 10)")
+        Exec("insert into patient_claims_payments (claim_id, payment_id) values (1, 11)")
+        Exec("insert into patient_claims_payments (claim_id, payment_id) values (2, 12)")
+        Exec("insert into patient_payment_detail (payment_id, ins_payments, ins_balance, pat_payments, pat_balance, adjust_writeoff, writeoff) values (10, 120, 0, 0, 0, 40, 0)")
+        Exec("insert into patient_payment_detail (payment_id, ins_payments, ins_balance, pat_payments, pat_balance, adjust_writeoff, writeoff) values (11, 0, 0, 30, 0, 0, 10)")
+        Exec("insert into patient_payment_detail (payment_id, ins_payments, ins_balance, pat_payments, pat_balance, adjust_writeoff, writeoff) values (12, 60, 25.5, 0, 14.5, 0, 0)")
+        swglobals.UpdateClaimBalances(1)
+        swglobals.UpdateClaimBalances(2)
+        Assert.Equal("Settled", Scalar("select status from patient_claims where claim_id = 1"))
+        Assert.Equal(150D, CDec(Scalar("select payments from patient_claims where claim_id = 1")))
+        Assert.Equal(1, Scalar("select count(*) from patient_claims_status where claim_id = 1 and status = 'Settled'"))
+        Assert.Equal("Open", Scalar("select status from patient_claims where claim_id = 2"))
+        Assert.Equal(40D, CDec(Scalar("select balance from patient_claims where claim_id = 2")))
+        Assert.Equal(25.5D, CDec(Scalar("select ins_balance from patient_claims where claim_id = 2")))
+    End Sub
+
+    <Fact>
+    Public Sub J17_MembershipBillIsInsertedThenUpdated()
+        Clear("patient_membership_bill")
+        swglobals.SetMembershipBill("4", "9", "50.00", "'3/1/2024'", "X1", "***1111", "VISA", "Not Paid", 50D, "N")
+        Assert.Equal(50D, CDec(Scalar("select amt_due from patient_membership_bill where patient_membership_bill_id = 9")))
+        Assert.True(IsDBNull(Scalar("select next_bill_generated from patient_membership_bill where patient_membership_bill_id = 9")))
+        swglobals.SetMembershipBill("4", "9", "75.25", "'4/1/2024'", "X2", "***2222", "MC", "Not Paid", 75.25D, "Y")
+        Assert.Equal(1, Scalar("select count(*) from patient_membership_bill"))
+        Assert.Equal(75.25D, CDec(Scalar("select amt_due from patient_membership_bill where patient_membership_bill_id = 9")))
+        Assert.Equal(#4/1/2024#, Scalar("select date_due from patient_membership_bill where patient_membership_bill_id = 9"))
+        Assert.Equal("X2", Scalar("select xc_account_id from patient_membership_bill where patient_membership_bill_id = 9"))
+    End Sub
+
+End Class
+
+Public Class LicenceTests
+
+    <Fact>
+    Public Sub J24_LicencePartsAndAWrongKeyRefused()
+        Clear("providers", "offices", "license_info")
+        Exec("insert into providers (provider_id, last_name, first_name) values (1, 'Smith', 'Ann')")
+        Exec("insert into offices (office_id, name, address1) values (1, 'Main', '1 Main St')")
+        Exec("insert into license_info (license_key) values ('not-a-key')")
+        Dim first As String = "", last As String = "", address As String = "", key As String = "", server As String = ""
+        swglobals.ObtainLicenseParts(first, last, address, key, server)
+        Assert.Equal(New String() {"Ann", "Smith", "1 Main St", "not-a-key"}, {first, last, address, key})
+        Assert.Equal(Environment.MachineName.ToUpperInvariant(), server)
+        swglobals.gbLicensed = False
+        Assert.False(swglobals.ValidateLicense(first, last, address, key, server))
+        Assert.False(swglobals.gbLicensed)
+    End Sub
+
+End Class

@@ -93,7 +93,7 @@ Friend Class Batch
                 RunSelect(CType(statement, SelectStatement))
             Case TypeOf statement Is IfStatement
                 Dim s As IfStatement = CType(statement, IfStatement)
-                If Test(s.Predicate) Then
+                If Test(s.Predicate, s.FirstTokenIndex + 1, s.ThenStatement.FirstTokenIndex - 1) Then
                     Execute(s.ThenStatement)
                 ElseIf s.ElseStatement IsNot Nothing Then
                     Execute(s.ElseStatement)
@@ -101,7 +101,7 @@ Friend Class Batch
             Case TypeOf statement Is WhileStatement
                 Dim s As WhileStatement = CType(statement, WhileStatement)
                 Try
-                    While Test(s.Predicate)
+                    While Test(s.Predicate, s.FirstTokenIndex + 1, s.Statement.FirstTokenIndex - 1)
                         Execute(s.Statement)
                     End While
                 Catch ex As BreakException
@@ -239,9 +239,11 @@ Friend Class Batch
         Return Query("SELECT " & t.Render(e), t.Parameters).Rows(0)(0)
     End Function
 
-    Private Function Test(ByVal p As BooleanExpression) As Boolean
+    ' The condition's text runs from after IF or WHILE to its statement (an EXISTS predicate's own
+    ' range leaves out the EXISTS keyword).
+    Private Function Test(ByVal p As BooleanExpression, ByVal first As Integer, ByVal last As Integer) As Boolean
         Dim t As New Translator(p, Me)
-        Return CInt(Query("SELECT CASE WHEN " & t.Render(p) & " THEN 1 ELSE 0 END", t.Parameters).Rows(0)(0)) = 1
+        Return CInt(Query("SELECT CASE WHEN " & t.Render(first, last) & " THEN 1 ELSE 0 END", t.Parameters).Rows(0)(0)) = 1
     End Function
 
     ' A value takes the variable's declared type, as an assignment does in SQL Server.
