@@ -110,3 +110,6 @@ CREATE TABLE patient_payment_detail (payment_id integer, ins_payments numeric(12
 CREATE TABLE patient_membership_bill (patient_membership_bill_id integer PRIMARY KEY, patient_membership_id integer, amt_due numeric(12,2),
   date_due datetime, status varchar(20), xc_account_id varchar(50), account varchar(50), account_type varchar(50), amt_due_next numeric(12,2),
   next_bill_generated varchar(1));
+
+-- Exercise-portal accounts
+CREATE TABLE online_interfaces (provider_id integer, vendor_id integer, physiotec_id varchar(50));

@@ -275,7 +275,7 @@ Partial Public Class swglobals
             ntpSocket.Close()
             Return result
         End Try
-        result = RawToDateTime(packet, 24, tickspersecond, epoch)
+        result = RawToDateTime(packet, 40, tickspersecond, epoch)
         ntpSocket.Shutdown(SocketShutdown.Both)
         ntpSocket.Close()
 
@@ -392,7 +392,7 @@ Partial Public Class swglobals
         ' The round trip through a string drops fractions of a second.
         Dim nistTimeS As DateTime = CDate(getTime("time-b.nist.gov", tickspersecond, epoch).Subtract(currentDateI).ToString("MM/dd/yyyy HH:mm:ss"))
 
-        tsDifference = nistTimeS - nistTimeS
+        tsDifference = CDate(local) - nistTimeS
         ' The tolerance is ±4 milliseconds.
         maxOffset = New TimeSpan(0, 0, 0, 0, 4)
         minOffset = New TimeSpan(0, 0, 0, 0, -4)
