@@ -74,6 +74,10 @@ Friend Class Batch
             Console.Error.WriteLine("Error: " & ex.MessageText & " in: " & sql)
             _out.ErrorToken(50000, ex.MessageText, ServerName)
             _out.Done(_doneToken, &H2 Or &H1, 0, 0)
+        Catch ex As Exception When TypeOf ex Is NotSupportedException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is KeyNotFoundException
+            Console.Error.WriteLine("Error: " & ex.Message & " in: " & sql)
+            _out.ErrorToken(50000, ex.Message, ServerName)
+            _out.Done(_doneToken, &H2 Or &H1, 0, 0)
         End Try
     End Sub
 

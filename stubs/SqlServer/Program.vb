@@ -25,6 +25,7 @@ Module Program
             Using cmd As New NpgsqlCommand(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "builtins.sql")), pg)
                 cmd.ExecuteNonQuery()
             End Using
+            pg.ReloadTypes()
         End Using
         Dim listener As New TcpListener(IPAddress.Loopback, port)
         listener.Start()
@@ -99,7 +100,8 @@ Module Program
                     tds.SendMessage(4, out.ToArray())
                 Loop
             End Using
-        Catch ex As IOException
+        Catch ex As Exception
+            Console.Error.WriteLine("Connection closed: " & ex.Message)
         Finally
             If pg IsNot Nothing Then pg.Dispose()
         End Try

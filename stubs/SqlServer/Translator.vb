@@ -44,12 +44,18 @@ Friend Class Translator
         For i As Integer = first To last
             Dim text As String = Nothing
             If Not _replace.TryGetValue(i, text) Then text = _tokens(i).Text
+            ' Words that T-SQL reads apart without a space ("5AND") get one for PostgreSQL.
+            If sb.Length > 0 AndAlso text.Length > 0 AndAlso IsWordChar(sb(sb.Length - 1)) AndAlso IsWordChar(text(0)) Then sb.Append(" "c)
             If showHidden OrElse Not _hidden.Contains(i) Then sb.Append(text)
             If _after.TryGetValue(i, text) Then sb.Append(text)
             Dim limit As TSqlFragment = Nothing
             If _limits.TryGetValue(i, limit) Then sb.Append(" LIMIT ").Append(Render(limit.FirstTokenIndex, limit.LastTokenIndex, True))
         Next
         Return sb.ToString()
+    End Function
+
+    Private Shared Function IsWordChar(ByVal c As Char) As Boolean
+        Return Char.IsLetterOrDigit(c) OrElse c = "_"c
     End Function
 
     Private Sub Replace(ByVal first As Integer, ByVal last As Integer, ByVal text As String)

@@ -11,11 +11,12 @@ CREATE OR REPLACE FUNCTION isnull(anycompatible, anycompatible) RETURNS anycompa
 DO $$ BEGIN
   CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 EXCEPTION WHEN duplicate_function THEN NULL; END $$;
--- The catalog BuildVisitCopySql reads: user tables and their columns.
+-- The catalog BuildVisitCopySql reads: user tables and their columns, names compared without case.
+CREATE EXTENSION IF NOT EXISTS citext;
 CREATE OR REPLACE VIEW sysobjects AS
-  SELECT c.relname::text AS name, c.oid::integer AS id, 'U'::text AS xtype
+  SELECT c.relname::citext AS name, c.oid::integer AS id, 'U'::text AS xtype
   FROM pg_class c JOIN pg_namespace n ON n.oid = c.relnamespace
   WHERE c.relkind = 'r' AND n.nspname = 'public';
 CREATE OR REPLACE VIEW syscolumns AS
-  SELECT a.attname::text AS name, a.attrelid::integer AS id, a.attnum::integer AS colid
+  SELECT a.attname::citext AS name, a.attrelid::integer AS id, a.attnum::integer AS colid
   FROM pg_attribute a WHERE a.attnum > 0 AND NOT a.attisdropped;
