@@ -240,7 +240,7 @@ Public Class NoteJobsTests
         AddHandler picker.Tick, Sub()
                                     For Each f As SelectSomething In Application.OpenForms.OfType(Of SelectSomething).ToList()
                                         Dim list As ListBox = f.Controls.OfType(Of ListBox).First()
-                                        list.SelectedIndex = list.FindStringExact("Jones, Bo")
+                                        list.SelectedItem = list.Items.Cast(Of KeyValuePair(Of Long, String)).First(Function(entry) entry.Value = "Jones, Bo")
                                         f.DialogResult = DialogResult.OK
                                     Next
                                 End Sub
