@@ -28,12 +28,18 @@ CREATE TABLE patient (patient_id integer PRIMARY KEY, last_name varchar(50), fir
   external_patient_no varchar(50));
 CREATE TABLE workflows (wf_id integer PRIMARY KEY, name varchar(100));
 CREATE TABLE workflow_items (screen_id integer, name varchar(100));
-CREATE TABLE security (security_id integer PRIMARY KEY, name varchar(100));
+CREATE TABLE security (security_id integer PRIMARY KEY, name varchar(100), allow_admin varchar(1), allow_new_visit varchar(1),
+  allow_edit_visit varchar(1), allow_new_case varchar(1), allow_edit_case varchar(1), allow_reports varchar(1), allow_new_patient varchar(1),
+  allow_edit_patient varchar(1), allow_edit_clinical_decisions varchar(1), allow_see_clinical_decisions varchar(1),
+  allow_transaction_edit varchar(1), allow_transaction_dt_edit varchar(1), allow_employee_hours_edit varchar(1),
+  allow_transaction_frm_app_edit varchar(1), dont_allow_employee_access varchar(1), dont_allow_security_access varchar(1),
+  dont_allow_billing_codes_access varchar(1), allow_transaction_edit_always varchar(1));
 CREATE TABLE color_scheme (color_scheme integer PRIMARY KEY, name varchar(100));
 CREATE TABLE treatment_categories (treatment_cat_id integer PRIMARY KEY, description varchar(100));
 CREATE TABLE screen_part (screen_part_id integer PRIMARY KEY, description varchar(100));
 CREATE TABLE diagnostic_codes (diagnostic_id integer, code varchar(20), description varchar(255), category varchar(100));
-CREATE TABLE cpt_codes (cpt_code varchar(20), description varchar(255));
+CREATE TABLE cpt_codes (cpt_code_id integer, cpt_code varchar(20), alternate_code varchar(20), description varchar(255), taxable varchar(1),
+  type varchar(20), file_to_insurance varchar(1));
 CREATE TABLE image_type (image_type_id varchar(20), description varchar(100));
 CREATE TABLE external_case_type (ext_case_type_id varchar(20), description varchar(100));
 CREATE TABLE treatment_area_categories (treatment_area_cat_id varchar(20), description varchar(100));
@@ -69,7 +75,8 @@ CREATE TABLE sms_providers (sms_provider_id integer PRIMARY KEY, name varchar(10
 CREATE TABLE form_groups (form_group_id integer PRIMARY KEY, description varchar(100));
 CREATE TABLE relationships (relationship_id integer PRIMARY KEY, description varchar(100), status varchar(20));
 CREATE TABLE online_vendor (vendor_id integer PRIMARY KEY, vendor_name varchar(100));
-CREATE TABLE membership (membership_id integer PRIMARY KEY, description varchar(100), status varchar(20));
+CREATE TABLE membership (membership_id integer PRIMARY KEY, description varchar(100), status varchar(20), price numeric(12,2),
+  billed_every_no integer, billed_every_period varchar(20), month_recurrency varchar(30), discount numeric(12,2));
 CREATE TABLE cdc_observation_identifiers (cdc_observation_id integer PRIMARY KEY, description varchar(255));
 CREATE TABLE route_code_set (route_code_set_id integer PRIMARY KEY, description varchar(100));
 CREATE TABLE body_site (body_site_id integer PRIMARY KEY, description varchar(100));
@@ -108,11 +115,25 @@ CREATE TABLE patient_claims (claim_id integer PRIMARY KEY, patient_id integer, t
   payments numeric(12,2), adjust_writeoff numeric(12,2), writeoff numeric(12,2));
 CREATE TABLE patient_claims_payments (claim_id integer, payment_id integer);
 CREATE TABLE patient_claims_status (claim_id integer, status varchar(20), create_employee_id integer, create_dt datetime);
-CREATE TABLE patient_payment_detail (payment_id integer, ins_payments numeric(12,2), ins_balance numeric(12,2), pat_payments numeric(12,2),
-  pat_balance numeric(12,2), adjust_writeoff numeric(12,2), writeoff numeric(12,2));
+CREATE TABLE patient_payment (payment_id integer PRIMARY KEY, patient_id integer, case_id integer, payment_dt datetime, fee_profile_id integer,
+  tax_rate numeric(6,3), reversed varchar(1), calc_level smallint, claim_generated varchar(1), membership_payment varchar(1),
+  patient_membership_bill_id integer);
+CREATE TABLE patient_payment_detail (payment_id integer, detail_id integer, cpt_code_id integer, amt numeric(12,2), units integer,
+  original varchar(1), description varchar(255), returned varchar(1), unused_payment_amt numeric(12,2), ins_payments numeric(12,2),
+  ins_balance numeric(12,2), pat_payments numeric(12,2), pat_balance numeric(12,2), adjust_writeoff numeric(12,2), writeoff numeric(12,2),
+  pat_due_amt numeric(12,2), ins_due_amt numeric(12,2));
+CREATE TABLE insurance_payment_distribution (insurance_payment_distrib_id integer PRIMARY KEY, insurance_payment_id integer, claim_id integer,
+  payment_id integer, detail_id integer, distrib_dt datetime, trans_amt numeric(12,2), trans_code varchar(30), transfer_to varchar(30),
+  create_employee_id integer, description varchar(255), create_dt datetime, orig_payment_id integer, orig_detail_id integer, cpt_code varchar(20));
+CREATE TABLE patient_deductibles (patient_id integer, case_id integer, payment_id integer, deductible_amt numeric(12,2), transaction_date datetime);
+CREATE TABLE patient_external_deductibles (patient_id integer, case_id integer, amt numeric(12,2), effective_dt datetime);
+CREATE TABLE patient_membership (patient_membership_id integer PRIMARY KEY, patient_id integer, membership_id integer, status varchar(20),
+  start_dt datetime, stop_dt datetime, next_payment_dt datetime, last_payment_dt datetime);
+CREATE TABLE appointment_status (status_id integer PRIMARY KEY, description varchar(50));
+CREATE TABLE xcharge_account (xcharge_account_id integer PRIMARY KEY, xc_user varchar(50), xc_password varchar(50));
 CREATE TABLE patient_membership_bill (patient_membership_bill_id integer PRIMARY KEY, patient_membership_id integer, amt_due numeric(12,2),
   date_due datetime, status varchar(20), xc_account_id varchar(50), account varchar(50), account_type varchar(50), amt_due_next numeric(12,2),
-  next_bill_generated varchar(1));
+  next_bill_generated varchar(1), amt_paid numeric(12,2));
 
 -- Exercise-portal accounts
 CREATE TABLE online_interfaces (provider_id integer, vendor_id integer, physiotec_id varchar(50));
@@ -131,7 +152,7 @@ CREATE TABLE checked_in (patient_id integer, case_id integer, provider_id intege
   appointment_id integer, status varchar(20), create_dt datetime, office_id integer, checked_out_dt datetime);
 CREATE TABLE system_settings (eclipse_path varchar(255), ezbis_export_path varchar(255), linkrunner_export_path varchar(255),
   inphase_export_path varchar(255), generic_export_path varchar(255), genius_export_path varchar(255), pmp_import_path varchar(255),
-  pmp_export_path varchar(255));
+  pmp_export_path varchar(255), pay_period_start_dt datetime, days_in_period integer);
 CREATE TABLE export_kiosk (external_patient_id varchar(50), external_provider_caseid varchar(50), create_dt datetime);
 CREATE TABLE visit_screens (visit_id integer, wf_item_id integer, create_dt datetime);
 CREATE TABLE visit_biometrics (visit_id integer);
