@@ -233,20 +233,27 @@ Public Class NoteJobsTests
         Assert.Equal(New Size(3, 2), signature.Size)
         Assert.Equal("Jones", last)
 
-        ' No provider: the picker lists slot 5 and the user picks Bo Jones.
+        ' No provider: the picker lists slot 5 and the user picks Bo Jones. The dialog runs on a
+        ' thread of its own, so no message left from another test's window can end it.
         swglobals.LoadComboBoxValues()
         signature = Nothing
-        Dim picker As New Timer With {.Interval = 200}
-        AddHandler picker.Tick, Sub()
-                                    For Each f As SelectSomething In Application.OpenForms.OfType(Of SelectSomething).ToList()
-                                        Dim list As ListBox = f.Controls.OfType(Of ListBox).First()
-                                        list.SelectedItem = list.Items.Cast(Of KeyValuePair(Of Long, String)).First(Function(entry) entry.Value = "Jones, Bo")
-                                        f.DialogResult = DialogResult.OK
-                                    Next
-                                End Sub
-        picker.Start()
-        swglobals.GetProviderSignature(0, signature, first, last)
-        picker.Dispose()
+        Dim user As New Threading.Thread(
+            Sub()
+                Dim picker As New Timer With {.Interval = 200}
+                AddHandler picker.Tick, Sub()
+                                            For Each f As SelectSomething In Application.OpenForms.OfType(Of SelectSomething).ToList()
+                                                Dim list As ListBox = f.Controls.OfType(Of ListBox).First()
+                                                list.SelectedItem = list.Items.Cast(Of KeyValuePair(Of Long, String)).First(Function(entry) entry.Value = "Jones, Bo")
+                                                f.DialogResult = DialogResult.OK
+                                            Next
+                                        End Sub
+                picker.Start()
+                swglobals.GetProviderSignature(0, signature, first, last)
+                picker.Dispose()
+            End Sub)
+        user.SetApartmentState(Threading.ApartmentState.STA)
+        user.Start()
+        user.Join()
         Assert.Equal(3, swglobals.gTempInteger1)
         Assert.Equal("Bo", first)
 
