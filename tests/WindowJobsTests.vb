@@ -163,6 +163,19 @@ Public Class WindowJobsTests
         End Using
     End Sub
 
+    ' Tooltip styling and screen grabs call user32 and gdi32, which this machine doesn't have: the
+    ' calls get as far as Windows' own functions and fail there.
+    <Fact>
+    Public Sub J32_J33_WindowsOnlyCallsStopAtUser32()
+        Dim tip As New ToolTip
+        Assert.ThrowsAny(Of Exception)(Sub() swglobals.SetBackColor(tip, Color.Red))
+        Using host As New Form With {.Size = New Size(200, 150)}
+            host.Show()
+            Assert.ThrowsAny(Of TypeLoadException)(Function() swglobals.CreateScreenshot2(host))
+            Assert.ThrowsAny(Of TypeLoadException)(Function() swglobals.CreateScreenshot(host))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub J37_UncPathForAPathUnderAShare()
         Dim conf As String = Path.GetTempFileName()
