@@ -78,6 +78,32 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
+    Public Sub J30_NewPatientTabGetsTheNextColourAndThePatient()
+        swglobals.gTabColors = New ArrayList
+        swglobals.LoadTabColors()
+        Assert.Equal(20, swglobals.gTabColors.Count)
+        swglobals.gMdiMainTab = New C1DockingTab
+        swglobals.gMdiTabWindow = New Form
+        swglobals.glblCurrentPatientText = New Label With {.Text = "Doe, Jane"}
+        swglobals.glblNoVisitsText = New Label
+        swglobals.glblLastVisitText = New Label
+        swglobals.glblExternalNoText = New Label
+        swglobals.gTabColorIndex = 0
+        swglobals.gnCurrentPatientId = 42
+        Dim frm As New Form With {.Name = "Summary"}
+        ' The form is placed on the tab through user32's SetParent, which this machine lacks.
+        Assert.ThrowsAny(Of TypeLoadException)(Sub() swglobals.CreateFormOnTabPage(frm, "Doe, Jane", 42))
+        frm.Close()
+        Dim page As C1DockingTabPage = CType(swglobals.gMdiMainTab.TabPages(0), C1DockingTabPage)
+        Assert.Equal("Doe, Jane", page.Text)
+        Assert.Equal(0, swglobals.gMdiMainTab.FindPage("Doe, Jane"))
+        Assert.Equal(Color.PaleGreen, page.TabBackColor)
+        Dim info As swglobals.structPatientEnvironmentVariables = CType(page.Tag, swglobals.structPatientEnvironmentVariables)
+        Assert.Equal(42, info.gnCurrentPatientId)
+        Assert.Equal("Doe, Jane", info.lblCurrentPatientText)
+    End Sub
+
+    <Fact>
     Public Sub J29_InfoIconsOnEveryDataRow()
         Dim grid As New C1FlexGrid
         grid.Rows.Count = 3
