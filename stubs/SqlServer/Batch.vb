@@ -20,7 +20,7 @@ Friend Class Batch
     Private ReadOnly _out As TokenWriter
     Private ReadOnly _doneToken As Byte
     Private ReadOnly _variables As New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
-    Private ReadOnly _cursors As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly _cursors As New Dictionary(Of String, SelectStatement)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _cursorRows As New Dictionary(Of String, Queue(Of Object()))(StringComparer.OrdinalIgnoreCase)
     Public ReadOnly ServerName As String
     Public ReadOnly Database As String
@@ -124,7 +124,7 @@ Friend Class Batch
             Case TypeOf statement Is OpenCursorStatement
                 Dim name As String = CType(statement, OpenCursorStatement).Cursor.Name.Value
                 Dim rows As New Queue(Of Object())
-                For Each row As Object() In Query(CType(_cursors(name), SelectStatement)).Rows
+                For Each row As Object() In Query(_cursors(name)).Rows
                     rows.Enqueue(row)
                 Next
                 _cursorRows(name) = rows

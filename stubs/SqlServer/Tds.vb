@@ -9,7 +9,6 @@ Friend Class TdsStream
     Private ReadOnly _stream As NetworkStream
     Private _packetId As Byte
     Public PacketSize As Integer = 4096
-    Public LastStatus As Byte
 
     Public Sub New(ByVal stream As NetworkStream)
         _stream = stream
@@ -22,7 +21,6 @@ Friend Class TdsStream
             Dim header(7) As Byte
             If Not ReadExact(header) Then Return Nothing
             type = header(0)
-            LastStatus = header(1)
             Dim body(header(2) * 256 + header(3) - 9) As Byte
             If Not ReadExact(body) Then Return Nothing
             message.Write(body, 0, body.Length)
