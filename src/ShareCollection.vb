@@ -13,9 +13,9 @@ Namespace Global.Melralin.Solutions.sharplibrary
         Public Shared Function PathToUnc(ByVal localPath As String) As String
             Dim bestShare As String = Nothing
             Dim bestPath As String = ""
+            Dim normalised As String = localPath.Replace("\"c, "/"c)
             For Each share As KeyValuePair(Of String, String) In ReadShares()
                 Dim root As String = share.Value.TrimEnd("/"c, "\"c)
-                Dim normalised As String = localPath.Replace("\"c, "/"c)
                 If root.Length > bestPath.Length AndAlso (String.Equals(normalised, root, StringComparison.OrdinalIgnoreCase) OrElse normalised.StartsWith(root & "/", StringComparison.OrdinalIgnoreCase)) Then
                     bestShare = share.Key
                     bestPath = root

@@ -20,7 +20,6 @@ Namespace Global.Melralin.Solutions.swdbhelper
         Private Shared Function CreateCommand(ByVal connection As SqlConnection, ByVal commandType As CommandType, ByVal commandText As String, ByVal commandParameters As SqlParameter()) As SqlCommand
             Dim cmd As New SqlCommand(commandText, connection)
             cmd.CommandType = commandType
-            cmd.CommandTimeout = 0
             If commandParameters IsNot Nothing Then cmd.Parameters.AddRange(commandParameters)
             Return cmd
         End Function
