@@ -54,7 +54,8 @@ CREATE TABLE reactions (description varchar(100));
 CREATE TABLE patient_medications (patient_id integer, medications_id integer, medication varchar(255), dose varchar(50), form varchar(50),
   route varchar(50), frequency varchar(50), status varchar(20), closed_dt datetime, create_dt datetime, effective_dt datetime,
   ndc_code varchar(20), fdb_code varchar(20), generic_name varchar(255), strength_value varchar(20), strength_unit varchar(20), dose_unit varchar(20));
-CREATE TABLE patient_lab_results (test_name varchar(100), patient_id integer, test_result_value varchar(50), numeric_result varchar(1));
+CREATE TABLE patient_lab_results (test_name varchar(100), patient_id integer, test_result_value varchar(50), numeric_result varchar(1),
+  test_date datetime);
 CREATE TABLE vaccine_codes (vaccine_id integer PRIMARY KEY, short_description varchar(100), status varchar(20));
 CREATE TABLE ethnicity (ethnicity_id integer PRIMARY KEY, description varchar(100), status varchar(20));
 CREATE TABLE language (language_id integer PRIMARY KEY, description varchar(100), status varchar(20), sequence_no integer);
@@ -193,3 +194,5 @@ DO $$ DECLARE t text; BEGIN
   LOOP EXECUTE format('CREATE TABLE %I (visit_id integer, notes text)', t); END LOOP;
 END $$;
 ALTER TABLE phys_exam_charges ADD COLUMN charge_id integer;
+ALTER TABLE phys_exam_custom ADD COLUMN screen_id integer;
+ALTER TABLE phys_exam_diagnosis ADD COLUMN diagnostic_id integer;

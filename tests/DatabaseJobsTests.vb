@@ -62,6 +62,22 @@ Public Class ClinicalTests
     End Sub
 
     <Fact>
+    Public Sub J12_DiagnosisAndDatedLabRules()
+        Clear("clinical_decisions", "clinical_decisions_status", "clinical_decisions_conditions", "clinical_decisions_medications", "clinical_decisions_laboratory", "clinical_decisions_assign", "patient", "visits", "phys_exam_diagnosis", "diagnostic_codes", "patient_lab_results")
+        Exec("insert into clinical_decisions (decision_id, status, rule_type) values (4, 'Active', 'Decision')")
+        Exec("insert into clinical_decisions_conditions (decision_id, diagnosis_code_id) values (4, 12)")
+        Exec("insert into clinical_decisions (decision_id, status, rule_type, include_dates, from_date, to_date) values (5, 'Active', 'Decision', 'Y', '1/1/2024', '12/31/2024')")
+        Exec("insert into clinical_decisions_laboratory (decision_id, test_name, measure, value, and_or) values (5, 'A1C', '>', 7, 'OR')")
+        Exec("insert into patient (patient_id, last_name) values (1, 'Doe')")
+        Exec("insert into visits (visit_id, patient_id, visit_date) values (3, 1, '3/1/2024')")
+        Exec("insert into diagnostic_codes (diagnostic_id, code) values (12, 'E11.9')")
+        Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (3, 12)")
+        Exec("insert into patient_lab_results (patient_id, test_name, test_result_value, numeric_result, test_date) values (1, 'A1C', '8.1', 'Y', '6/1/2024')")
+        swglobals.gnCurrentPatientId = 1
+        Assert.Equal(New Object() {"4", "5"}, swglobals.RunClinicalDecisions(1).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub J27_ServerTimeAsHoursMinutesSeconds()
         Connect()
         swglobals.gTimeOffset = 0

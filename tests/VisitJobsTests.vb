@@ -39,6 +39,22 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
+    Public Sub J7_ExcludedCustomScreenIsNotCopied()
+        Clear("visits", "phys_exam_custom", "patient_complaints")
+        SetCopyTemplates()
+        Exec("insert into visits (visit_id, patient_id, case_id) values (3, 1, 2)")
+        Exec("insert into phys_exam_custom (visit_id, screen_id, notes) values (3, 75, 'custom 1')")
+        Exec("insert into phys_exam_custom (visit_id, screen_id, notes) values (3, 76, 'kept')")
+        swglobals.gNoCopyCustomScreen1 = True
+        swglobals.gSQL_phys_exam_custom = swglobals.BuildVisitCopySql("phys_exam_custom")
+        swglobals.gNoCopyCustomScreen1 = False
+        Using closer As Timer = WindowJobsTests.CloseMessageBoxes()
+            swglobals.CopyPriorVisit(3, 0)
+        End Using
+        Assert.Equal("kept", Scalar("select string_agg(notes, ',') from phys_exam_custom where visit_id = 4"))
+    End Sub
+
+    <Fact>
     Public Sub J8_DeleteVisitRemovesItsRowsAndAudits()
         Clear("visits", "soap", "patient_complaints", "patient_complaints_detail", "audit")
         Exec("insert into visits (visit_id, patient_id, case_id) values (5, 1, 2)")
