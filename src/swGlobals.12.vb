@@ -149,7 +149,7 @@ Partial Public Class swglobals
             End If
 
             'Get Case Information
-            sSQL = "select eclipse_case_no, provider_id from cases where patient_id = " & gnCurrentPatientId.ToString & " and case_id = " & CaseId.ToString
+            sSQL = "select eclipse_case_no, provider_id from cases where patient_id = " & PatientId.ToString & " and case_id = " & CaseId.ToString
             dataReader = ExecuteReader(gDBConnection1, CommandType.Text, sSQL)
             dataReader.Read()
             nCaseId = intNullToEmpty(dataReader("eclipse_case_no"))

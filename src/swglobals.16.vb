@@ -107,7 +107,7 @@ Partial Public Class swglobals
 		End If
 		Dim sSQL As String = "IF EXISTS (SELECT * FROM patient_membership_bill WHERE patient_membership_id = @patient_membership_id and patient_membership_bill_id = @patient_membership_bill_id) " & _
 							"BEGIN " & _
-							"UPDATE patient_membership_bill SET amt_due = @amt_due, date_due = @date_due, xc_account_id = @xc_account_id, account = @account, account_type = @account_type, amt_due_next = @amt_due_next WHERE status = 'Not Paid' AND patient_membership_id = @patient_membership_id" & _
+							"UPDATE patient_membership_bill SET amt_due = @amt_due, date_due = @date_due, xc_account_id = @xc_account_id, account = @account, account_type = @account_type, amt_due_next = @amt_due_next WHERE status = 'Not Paid' AND patient_membership_id = @patient_membership_id and patient_membership_bill_id = @patient_membership_bill_id" & _
 							" END " & _
 							"ELSE " & _
 							"BEGIN " & _

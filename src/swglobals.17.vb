@@ -254,7 +254,7 @@ Partial Public Class swglobals
         ' Example: with a start 20 days ago and a 14-day period, the loop stops 8 days ahead and
         ' steps back to 6 days ago.
         If dCycleStart <> Nothing And nDaysInPeriod <> 0 Then
-            Do While dPayPeriod < Today
+            Do While dPayPeriod <= Today
                 dPayPeriod = dPayPeriod.AddDays(nDaysInPeriod)
             Loop
             dPayPeriod = dPayPeriod.AddDays(-nDaysInPeriod)

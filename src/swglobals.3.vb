@@ -910,7 +910,7 @@ Partial Public Class swglobals
         ElseIf Type = 3 Then
             whereClause = "message_type = 'Reminder'"
         ElseIf Type = 4 Then
-            whereClause = "message_type = 'Scheduled Alert' OR message_type = 'Reminder' "
+            whereClause = "(message_type = 'Scheduled Alert' OR message_type = 'Reminder') "
         ElseIf Type = 5 Then
             whereClause = "message_type = 'Kiosk Alert' "
         End If

@@ -269,6 +269,9 @@ Public Class SettingsTests
         Assert.Equal(Today, swglobals.CalculateCurrentPayPeriod())
         Exec("insert into system_settings (pay_period_start_dt, days_in_period) values ('" & Today.AddDays(-30).ToString("yyyy-MM-dd") & "', 14)")
         Assert.Equal(Today.AddDays(-2), swglobals.CalculateCurrentPayPeriod())
+        ' On a period's first day, that day is the start.
+        Exec("update system_settings set pay_period_start_dt = '" & Today.AddDays(-28).ToString("yyyy-MM-dd") & "'")
+        Assert.Equal(Today, swglobals.CalculateCurrentPayPeriod())
     End Sub
 
     <Fact>

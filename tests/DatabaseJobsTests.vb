@@ -117,10 +117,12 @@ Public Class BillingTests
         swglobals.SetMembershipBill("4", "9", "50.00", "'3/1/2024'", "X1", "***1111", "VISA", "Not Paid", 50D, "N")
         Assert.Equal(50D, CDec(Scalar("select amt_due from patient_membership_bill where patient_membership_bill_id = 9")))
         Assert.True(IsDBNull(Scalar("select next_bill_generated from patient_membership_bill where patient_membership_bill_id = 9")))
+        Exec("insert into patient_membership_bill (patient_membership_bill_id, patient_membership_id, amt_due, status) values (10, 4, 20, 'Not Paid')")
         swglobals.SetMembershipBill("4", "9", "75.25", "'4/1/2024'", "X2", "***2222", "MC", "Not Paid", 75.25D, "Y")
-        Assert.Equal(1, Scalar("select count(*) from patient_membership_bill"))
+        Assert.Equal(2, Scalar("select count(*) from patient_membership_bill"))
         Assert.Equal(75.25D, CDec(Scalar("select amt_due from patient_membership_bill where patient_membership_bill_id = 9")))
         Assert.Equal(#4/1/2024#, Scalar("select date_due from patient_membership_bill where patient_membership_bill_id = 9"))
+        Assert.Equal(20D, CDec(Scalar("select amt_due from patient_membership_bill where patient_membership_bill_id = 10")))
         Assert.Equal("X2", Scalar("select xc_account_id from patient_membership_bill where patient_membership_bill_id = 9"))
     End Sub
 

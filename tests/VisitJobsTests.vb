@@ -124,7 +124,8 @@ Public Class VisitJobsTests
         Exec("insert into patient (patient_id, external_patient_id) values (1, 'EXT-9')")
         Exec("insert into cases (case_id, patient_id, provider_id, eclipse_case_no) values (2, 1, 4, 77)")
         Exec("insert into system_settings (generic_export_path) values ('" & folder & "')")
-        swglobals.gnCurrentPatientId = 1
+        ' The arriving patient need not be the one open on screen.
+        swglobals.gnCurrentPatientId = 3
         swglobals.gGenericImportEnabled = True
         Try
             swglobals.ExportCheckinToExternalSystems(1, 2)
@@ -340,11 +341,14 @@ Public Class NoteJobsTests
         Exec("insert into alert_types (alert_type_id, description, status, message_type) values (2, 'Kiosk', 'Active', 'Kiosk Alert')")
         Exec("insert into alert_types (alert_type_id, description, status, message_type) values (3, 'Memo', 'Active', 'Reminder')")
         Exec("insert into patient_medication_allergy (patient_id, medication) values (1, 'Latex')")
+        Exec("insert into alert_types (alert_type_id, description, status, message_type) values (4, 'Old', 'Inactive', 'Scheduled Alert')")
         swglobals.ReLoadPhraseCategories()
         swglobals.ReLoadAlertTypes(5)
+        Assert.Equal(New String() {"Kiosk", ""}, swglobals.ComboBoxValues(23).Description)
+        swglobals.ReLoadAlertTypes(4)
         swglobals.ReLoadAllergyCategories()
         Assert.Equal(New String() {"Phrases A", ""}, swglobals.ComboBoxValues(21).Description)
-        Assert.Equal(New String() {"Kiosk", ""}, swglobals.ComboBoxValues(23).Description)
+        Assert.Equal(New String() {"Memo", ""}, swglobals.ComboBoxValues(23).Description)
         Assert.Equal(New String() {"Latex", ""}, swglobals.ComboBoxValues(43).Description)
     End Sub
 
