@@ -19,7 +19,10 @@ Public Class ComboBoxTests
 
     <Fact>
     Public Sub J3_ListsComeFromTheirTablesAndEndBlank()
-        Clear("providers", "insurance")
+        Clear("providers", "insurance", "wf_categories")
+        Exec("insert into wf_categories (wf_category_id, name) values (1, 'Oswestry Index')")
+        Exec("insert into wf_categories (wf_category_id, name) values (2, 'Roland Morris')")
+        Exec("insert into wf_categories (wf_category_id, name) values (3, 'Billing')")
         Exec("insert into providers (provider_id, last_name, first_name, status, seq_no) values (2, 'Smith', 'Ann', 'Active', 1)")
         Exec("insert into providers (provider_id, last_name, first_name, status, seq_no) values (3, 'Jones', 'Bo', 'Inactive', 2)")
         Exec("insert into insurance (insurance_id, name, state, address1, status) values (4, 'Acme', null, '1 Main St', 'Active')")
@@ -29,6 +32,7 @@ Public Class ComboBoxTests
         Assert.Equal(New String() {"Smith, Ann", ""}, swglobals.ComboBoxValues(5).Description)
         Assert.Equal(New Long() {2, -1}, swglobals.ComboBoxValues(5).nCodeValue)
         Assert.Equal(New String() {"Acme - , 1 Main St", ""}, swglobals.ComboBoxValues(7).Description)
+        Assert.Equal(New String() {"Oswestry Index", "Roland Morris", ""}, swglobals.ComboBoxValues(26).Description)
     End Sub
 
 End Class

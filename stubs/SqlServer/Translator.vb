@@ -152,6 +152,18 @@ Friend Class Translator
         End Select
     End Sub
 
+    ' SQL Server's collation is case-insensitive: LIKE ignores case.
+    Public Overrides Sub Visit(ByVal node As LikePredicate)
+        For i As Integer = node.FirstExpression.LastTokenIndex + 1 To node.SecondExpression.FirstTokenIndex - 1
+            If _tokens(i).TokenType = TSqlTokenType.Like Then Replace(i, i, "ILIKE")
+        Next
+    End Sub
+
+    ' SQL Server sorts NULLs as the lowest values: first ascending, last descending.
+    Public Overrides Sub Visit(ByVal node As ExpressionWithSortOrder)
+        Append(node.LastTokenIndex, If(node.SortOrder = SortOrder.Descending, " NULLS LAST", " NULLS FIRST"))
+    End Sub
+
     ' PostgreSQL takes only the column's own name after SET.
     Public Overrides Sub Visit(ByVal node As AssignmentSetClause)
         If node.Column IsNot Nothing AndAlso node.Column.MultiPartIdentifier.Identifiers.Count > 1 Then
