@@ -1,6 +1,6 @@
 ' Stand-in for the ComponentOne docking tab control (C1.Win.C1Command), which cannot be had here.
 ' Only what the library calls: a working tab control built on the WinForms TabControl, with
-' pages found by their tab text and a tab colour kept on each page.
+' pages found by their tab text and each tab painted in its page's colour.
 Imports System.Drawing
 Imports System.Windows.Forms
 
@@ -8,6 +8,24 @@ Namespace C1.Win.C1Command
 
     Public Class C1DockingTab
         Inherits TabControl
+
+        Public Sub New()
+            DrawMode = TabDrawMode.OwnerDrawFixed
+        End Sub
+
+        ' Each tab is filled with its page's colour (the selected one's when it is selected).
+        Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
+            Dim page As TabPage = TabPages(e.Index)
+            Dim color As Color = SystemColors.Control
+            Dim dockingPage As C1DockingTabPage = TryCast(page, C1DockingTabPage)
+            If dockingPage IsNot Nothing Then color = If(e.Index = SelectedIndex, dockingPage.TabBackColorSelected, dockingPage.TabBackColor)
+            If color.IsEmpty Then color = SystemColors.Control
+            Using brush As New SolidBrush(color)
+                e.Graphics.FillRectangle(brush, e.Bounds)
+            End Using
+            TextRenderer.DrawText(e.Graphics, page.Text, Font, e.Bounds, page.ForeColor)
+            MyBase.OnDrawItem(e)
+        End Sub
 
         ' Index of the first page whose tab text is the given text, or -1.
         Public Function FindPage(ByVal text As String) As Integer
