@@ -16,7 +16,7 @@ Namespace C1.Win.C1Command
         ' Each tab is filled with its page's colour (the selected one's when it is selected).
         Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
             Dim page As TabPage = TabPages(e.Index)
-            Dim color As Color = SystemColors.Control
+            Dim color As Color
             Dim dockingPage As C1DockingTabPage = TryCast(page, C1DockingTabPage)
             If dockingPage IsNot Nothing Then color = If(e.Index = SelectedIndex, dockingPage.TabBackColorSelected, dockingPage.TabBackColor)
             If color.IsEmpty Then color = SystemColors.Control
