@@ -198,10 +198,10 @@ Partial Public Class swglobals
         rs.Close()
 
         For startCounter = 0 To ClinicalDecisionRuleIDDataTable.Count - 1
-            'get the status rows of this decision for the current patient
+            'get the status rows of this decision for the patient
             sqlStatus = "N"
             showIt = True
-            sql = "SELECT dismissed from clinical_decisions_status where patient_id = " & gnCurrentPatientId.ToString & " and decision_id = " & ClinicalDecisionRuleIDDataTable(startCounter).ToString
+            sql = "SELECT dismissed from clinical_decisions_status where patient_id = " & PatientId.ToString & " and decision_id = " & ClinicalDecisionRuleIDDataTable(startCounter).ToString
             rs = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sql)
             While rs.Read
                 sqlStatus = sNullToEmpty(rs!dismissed)
@@ -223,17 +223,20 @@ Partial Public Class swglobals
                     sqlFullOutput = sqlFullOutput.Replace("XXXXXX", PatientId.ToString)
                     rs = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sqlFullOutput)
                     'should only be one row
-                    If rs.Read = True Then
-                        'show the decision
-                        ShowDecisionIds.Add(ClinicalDecisionRuleIDDataTable(startCounter))
-                        showDiagnosis = True
-                    End If
-                    rs.Close()
+                    Try
+                        If rs.Read = True Then
+                            'show the decision
+                            ShowDecisionIds.Add(ClinicalDecisionRuleIDDataTable(startCounter))
+                            showDiagnosis = True
+                        End If
+                    Finally
+                        rs.Close()
+                    End Try
                     If showDiagnosis = True Then
                         'next add the record to the database table-
                         'so we dont show it again
                         sql = "insert into clinical_decisions_status (status_id, decision_id, patient_id, viewed, dismissed " & _
-                              ") VALUES (" & GetKey("clinical_decisions_status", "status_id").ToString & "," & ClinicalDecisionRuleIDDataTable(startCounter).ToString & "," & gnCurrentPatientId.ToString & "," & "'N','N')"
+                              ") VALUES (" & GetKey("clinical_decisions_status", "status_id").ToString & "," & ClinicalDecisionRuleIDDataTable(startCounter).ToString & "," & PatientId.ToString & "," & "'N','N')"
                         dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sql)
                     End If
 

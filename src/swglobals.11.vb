@@ -80,16 +80,19 @@ Partial Public Class swglobals
         While i < decisionIDs.Count
             currentDecisionID = CStr(decisionIDs.Item(i))
 
-            ' The criteria lists are recreated for each decision so one rule's conditions never
-            ' carry into the next.
+            ' The criteria lists and the date range are reset for each decision so one rule's
+            ' conditions never carry into the next.
             diagnosisCodeIDs = New ArrayList
             medications = New ArrayList
             LabResultList = New ListView
             lvClinicalDecisionsStatus = New ListView
+            fromDate = ""
+            toDate = ""
+            includeDates = ""
 
             ' Status rows are reloaded on every pass, so each decision sees any inserts made
             ' earlier in this run.
-            sql = "SELECT status_id, decision_id, patient_id, dismissed from clinical_decisions_status where patient_id = " & gnCurrentPatientId.ToString
+            sql = "SELECT status_id, decision_id, patient_id, dismissed from clinical_decisions_status where patient_id = " & patientId.ToString
             rdr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sql)
 
             While rdr.Read()
@@ -140,14 +143,17 @@ Partial Public Class swglobals
                 sql = "SELECT DISTINCT test_name, measure, value, and_or from clinical_decisions_laboratory WHERE decision_id=" & currentDecisionID
                 rdr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sql)
 
-                While rdr.Read()
-                    myListViewItem = New ListViewItem(CStr(rdr("test_name")).Replace("'", "''"))
-                    myListViewItem.SubItems.Add(SqlComparison(sNullToEmpty(rdr("measure"))))
-                    myListViewItem.SubItems.Add(SqlNumber(rdr("value")))
-                    myListViewItem.SubItems.Add(sNullToEmpty(rdr("and_or")))
-                    LabResultList.Items.Add(myListViewItem)
-                End While
-                rdr.Close()
+                Try
+                    While rdr.Read()
+                        myListViewItem = New ListViewItem(CStr(rdr("test_name")).Replace("'", "''"))
+                        myListViewItem.SubItems.Add(SqlComparison(sNullToEmpty(rdr("measure"))))
+                        myListViewItem.SubItems.Add(SqlNumber(rdr("value")))
+                        myListViewItem.SubItems.Add(sNullToEmpty(rdr("and_or")))
+                        LabResultList.Items.Add(myListViewItem)
+                    End While
+                Finally
+                    rdr.Close()
+                End Try
 
                 'Collect sex, age, race and other information for this current decision
                 sql = "SELECT  sex, age_condition,age_begin,age_end,race,ethnicity_id,language_id, description,from_date,to_date,include_dates FROM clinical_decisions WHERE decision_id=" & currentDecisionID
@@ -211,16 +217,17 @@ Partial Public Class swglobals
                 End If
 
                 ' Nothing is added without ageBegin, or for an age_condition text not listed here.
-                ' "Between" is inclusive at both ends, so 18 and 65 give ">= 18 AND ... <= 65".
+                ' "Between" is inclusive at both ends, so 18 and 65 give ">= 18 AND ... <= 65"; with
+                ' no age_end it is ">= 18" alone.
                 If (ageType <> "" And ageBegin <> "") Then
 
-                    If ageType = "Between" Then
+                    If ageType = "Between" And ageEnd <> "" Then
                         If Where = " Where " Then
                             Where &= "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString() & ")) >= " & ageBegin & " AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString() & ")) <= " & ageEnd & " "
                         Else
                             Where &= "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString() & ")) >= " & ageBegin & " AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString() & ")) <= " & ageEnd & " "
                         End If
-                    ElseIf ageType = "Greater than or equal to" Then
+                    ElseIf ageType = "Greater than or equal to" Or ageType = "Between" Then
                         If Where = " Where " Then
                             Where &= "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString() & ")) >= " & ageBegin & " "
                         Else
@@ -324,9 +331,9 @@ Partial Public Class swglobals
                 If LabResultList.Items.Count > 0 Then
                     Dim somethingelse As String
                     ' The join mode comes only from the first lab row's and_or. "OR" builds one
-                    ' subquery in which any listed test may match. "AND" joins a separate aliased
-                    ' copy of patient_lab_results per row, so every test must match. Any other
-                    ' value adds no lab condition at all, and and_or on later rows is never read.
+                    ' subquery in which any listed test may match. Any other value, an empty one
+                    ' included, joins a separate aliased copy of patient_lab_results per row, so
+                    ' every test must match. and_or on later rows is never read.
                     If LabResultList.Items(0).SubItems(3).Text = "OR" Then
 
                         ' This separator goes before every lab item except the first.
@@ -374,7 +381,7 @@ Partial Public Class swglobals
                             Where &= "))"
                         End If
 
-                    ElseIf LabResultList.Items(0).SubItems(3).Text = "AND" Then
+                    Else
                         For Each myListViewItem In LabResultList.Items
                             If Where = " Where " Then
                                 ' The alias suffix is the row's ListView index, so each lab row
@@ -438,7 +445,7 @@ Partial Public Class swglobals
                     ' Only matches get a status row, with viewed and dismissed set to 'N'. The
                     ' next run takes the shortcut above for them, while rules that did not match
                     ' are evaluated again on every run.
-                    sql = "insert into clinical_decisions_status (status_id, decision_id, patient_id, viewed, dismissed ) VALUES (" & GetKey("clinical_decisions_status", "status_id").ToString() & "," & currentDecisionID & "," & gnCurrentPatientId.ToString & ",'N','N')"
+                    sql = "insert into clinical_decisions_status (status_id, decision_id, patient_id, viewed, dismissed ) VALUES (" & GetKey("clinical_decisions_status", "status_id").ToString() & "," & currentDecisionID & "," & patientId.ToString & ",'N','N')"
                     dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sql)
                 End If
 

@@ -176,7 +176,7 @@ Partial Public Class swglobals
             ' Only PatientName is quote-escaped. Timestamps are cut to 19 characters to drop the
             ' "Z" of the "u" format. Created and check-in times come from dbo.offsetdate with
             ' gTimeOffset.
-            strSql = strSql & ",'','" & status_dt.ToString("u").Substring(0, 19) & "','" & enddate.ToString("u").Substring(0, 19) & "', '" & visit_type_name & "', '" & FixQuotesForSql(PatientName) & "','" & propsString & "'," & serviceID & "," & resourceId & ", dbo.offsetdate(" & gTimeOffset.ToString & "), " & CaseId.ToString & ", 1, " & visit_type_id & ",dbo.offsetdate(" & gTimeOffset.ToString & "),"
+            strSql = strSql & ",'','" & status_dt.ToString("u").Substring(0, 19) & "','" & enddate.ToString("u").Substring(0, 19) & "', '" & visit_type_name & "', '" & FixQuotesForSql(PatientName) & "','" & propsString & "'," & serviceID & "," & resourceId & ", dbo.offsetdate(" & gTimeOffset.ToString & "), " & CaseId.ToString & ", " & statusid & ", " & visit_type_id & ",dbo.offsetdate(" & gTimeOffset.ToString & "),"
             ' recurring_id is set to the appointment's own id.
             strSql = strSql & sAppointmentId & "," & sUpdateVisitID & "," & gnEmployeeId.ToString
             strSql = strSql & ") End "
@@ -308,6 +308,7 @@ Partial Public Class swglobals
                 If patientEnvVars.gnCurrentPatientId = patientId Then
                     myFormsCount = patientEnvVars.OpenFormsType.Count
                     tabExistsForPatient = True
+                    newTab = tab
                     Exit For
                 End If
             Next
@@ -365,20 +366,19 @@ Partial Public Class swglobals
             gMdiMainTab.SelectedIndex = gMdiMainTab.TabCount - 1
 
         Else
-            ' An existing tab is located by tabName, not by patient id, so tabName must match that
-            ' tab's text.
-            If Not FormExistsOnTab(gMdiMainTab.TabPages(gMdiMainTab.FindPage(tabName)), CreatedForm) Then
+            ' newTab holds the patient's tab found above, whatever its text.
+            If Not FormExistsOnTab(newTab, CreatedForm) Then
 
                 ' When the patient's tab already has forms open, the new form is neither placed
                 ' nor shown. The tab is only selected.
                 If myFormsCount = 0 Then
                     'only add form if we are not looking at it right now.  if looking a
                     'patient demographic screen then all forms including this one are hidden
-                    CenterWindowInTab(CreatedForm, CType(gMdiMainTab.TabPages(gMdiMainTab.FindPage(tabName)), C1DockingTabPage))
+                    CenterWindowInTab(CreatedForm, newTab)
                     CreatedForm.Show()
                 End If
             End If
-            gMdiMainTab.SelectedTab = gMdiMainTab.TabPages(gMdiMainTab.FindPage(tabName))
+            gMdiMainTab.SelectedTab = newTab
         End If
 
     End Sub
@@ -589,9 +589,10 @@ Partial Public Class swglobals
     End Sub
 
     Private Shared Sub FormClosedOnTabPage(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
-        ' Updates the list of the selected tab, which is not necessarily the tab the form was
-        ' placed on.
-        ControlRemovedFromTabPageB(CType(sender, Form), gMdiMainTab.SelectedTab)
+        ' Updates the list of the tab whose stack holds the form, which need not be the selected one.
+        For Each tab As C1DockingTabPage In gMdiMainTab.TabPages
+            If CType(tab.Tag, structPatientEnvironmentVariables).OpenForms.Contains(sender) Then ControlRemovedFromTabPageB(CType(sender, Form), tab)
+        Next
     End Sub
 
 

@@ -222,14 +222,13 @@ Partial Public Class swglobals
                 ' Every other row, including one with cpt_code_id -1, is a charge.
                 If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
                     If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
-                        ' GetDecimal(4) reads b.amt by position, so amt must stay fifth in the
-                        ' select list. GetDecimal throws if amt is null.
-                        AmtPaid = AmtPaid + decNullToZero(dr.GetDecimal(4))
-                        TotalPaid = TotalPaid + decNullToZero(dr.GetDecimal(4))
+                        ' A null amt reads as 0.
+                        AmtPaid = AmtPaid + decNullToZero(dr("amt"))
+                        TotalPaid = TotalPaid + decNullToZero(dr("amt"))
                     End If
                 Else
                     Units = intNullToEmpty(dr("units"))
-                    AmountPaid = decNullToZero(dr.GetDecimal(4))
+                    AmountPaid = decNullToZero(dr("amt"))
                     InsPayNumber = decNullToZero(dr("ins_payments"))
                     AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
                     InsPayWo = decNullToZero(dr("writeoff"))
@@ -291,11 +290,11 @@ Partial Public Class swglobals
                 ' unused_payment_amt.
                 If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
                     If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
-                        TotalPaid = TotalPaid + decNullToZero(dr.GetDecimal(4))
+                        TotalPaid = TotalPaid + decNullToZero(dr("amt"))
                     End If
                 Else
                     Units = intNullToEmpty(dr("units"))
-                    AmountPaid = decNullToZero(dr.GetDecimal(4))
+                    AmountPaid = decNullToZero(dr("amt"))
                     InsPayNumber = decNullToZero(dr("ins_payments"))
                     AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
                     InsPayWo = decNullToZero(dr("writeoff"))
@@ -374,11 +373,11 @@ Partial Public Class swglobals
                 TaxRate = decNullToZero(dr("tax_rate")) * 0.01
                 If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
                     If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
-                        TotalPaid = TotalPaid + decNullToZero(dr.GetDecimal(4))
+                        TotalPaid = TotalPaid + decNullToZero(dr("amt"))
                     End If
                 Else
                     Units = intNullToEmpty(dr("units"))
-                    AmountPaid = decNullToZero(dr.GetDecimal(4))
+                    AmountPaid = decNullToZero(dr("amt"))
                     If sNullToEmpty(dr("taxable")) = "Y" Then
                         TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
                     Else

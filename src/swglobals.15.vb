@@ -86,9 +86,8 @@ Partial Public Class swglobals
             ' tax_rate is held as a percentage, and the 0.01 factor turns 8.25 into 0.0825.
             TaxRate = decNullToZero(Reader("tax_rate")) * 0.01
             Units = intNullToEmpty(Reader("units"))
-            ' Reads b.amt by position 4, so b.amt must stay fifth in the select list. GetDecimal
-            ' does not hand back DBNull, so decNullToZero only sees non-NULL amounts here.
-            Charge = decNullToZero(Reader.GetDecimal(4))
+            ' A null amt reads as 0.
+            Charge = decNullToZero(Reader("amt"))
             Pmts = decNullToZero(Reader("ins_payments"))
             Adjs = decNullToZero(Reader("adjust_writeoff"))
             WOff = decNullToZero(Reader("writeoff"))
@@ -299,7 +298,7 @@ Partial Public Class swglobals
         Catch ex As Exception
 
         Finally
-            If Not Reader.IsClosed Then Reader.Close()
+            If Reader IsNot Nothing AndAlso Not Reader.IsClosed Then Reader.Close()
         End Try
 
         Return med_str
@@ -414,7 +413,7 @@ Partial Public Class swglobals
         Catch ex As Exception
 
         Finally
-            If Not Reader.IsClosed Then Reader.Close()
+            If Reader IsNot Nothing AndAlso Not Reader.IsClosed Then Reader.Close()
         End Try
 
         Return med_str

@@ -474,27 +474,25 @@ Partial Public Class swglobals
 			 " where security_id = " & SecurityId.ToString
 			Dim reader As SqlDataReader = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sSQL)
 			reader.Read()
-			' This branch only clears allow flags and only sets the dont_allow flags and
-			' gSecurityAllowEditTransactionsAlways to True. A flag the row permits keeps whatever
-			' value it already had.
-			If sNullToEmpty(reader.Item("allow_admin")) <> "Y" Then gSecurityAllowAdmin = False
-			If sNullToEmpty(reader.Item("allow_new_visit")) <> "Y" Then gSecurityAllowNewVisit = False
-			If sNullToEmpty(reader.Item("allow_edit_visit")) <> "Y" Then gSecurityAllowEditVisit = False
-			If sNullToEmpty(reader.Item("allow_new_case")) <> "Y" Then gSecurityAllowNewCase = False
-			If sNullToEmpty(reader.Item("allow_edit_case")) <> "Y" Then gSecurityAllowEditCase = False
-			If sNullToEmpty(reader.Item("allow_new_patient")) <> "Y" Then gSecurityAllowNewPatient = False
-			If sNullToEmpty(reader.Item("allow_edit_patient")) <> "Y" Then gSecurityAllowEditPatient = False
-			If sNullToEmpty(reader.Item("allow_reports")) <> "Y" Then gSecurityAllowPatientReports = False
-			If sNullToEmpty(reader.Item("allow_edit_clinical_decisions")) <> "Y" Then gSecurityAllowEditClinicalDecisions = False
-			If sNullToEmpty(reader.Item("allow_see_clinical_decisions")) <> "Y" Then gSecurityAllowSeeClinicalDecisions = False
-			If sNullToEmpty(reader.Item("allow_transaction_edit")) <> "Y" Then gSecurityAllowEditTransactions = False
-			If sNullToEmpty(reader.Item("allow_transaction_dt_edit")) <> "Y" Then gSecurityAllowEditTransactionDate = False
-			If sNullToEmpty(reader.Item("allow_employee_hours_edit")) <> "Y" Then gSecurityAllowEmployeeHours = False
-			If sNullToEmpty(reader.Item("allow_transaction_frm_app_edit")) <> "Y" Then gSecurityAllowEditTransactionsFromAppointment = False
-			If sNullToEmpty(reader.Item("dont_allow_employee_access")) = "Y" Then gDontAllowEmployeeScreenAccess = True
-			If sNullToEmpty(reader.Item("dont_allow_security_access")) = "Y" Then gDontAllowSecurityScreenAccess = True
-			If sNullToEmpty(reader.Item("dont_allow_billing_codes_access")) = "Y" Then gDontAllowBillingCodesAccess = True
-			If sNullToEmpty(reader.Item("allow_transaction_edit_always")) = "Y" Then gSecurityAllowEditTransactionsAlways = True
+			' Every flag is set from this row, so nothing carries over from the user before.
+			gSecurityAllowAdmin = (sNullToEmpty(reader.Item("allow_admin")) = "Y")
+			gSecurityAllowNewVisit = (sNullToEmpty(reader.Item("allow_new_visit")) = "Y")
+			gSecurityAllowEditVisit = (sNullToEmpty(reader.Item("allow_edit_visit")) = "Y")
+			gSecurityAllowNewCase = (sNullToEmpty(reader.Item("allow_new_case")) = "Y")
+			gSecurityAllowEditCase = (sNullToEmpty(reader.Item("allow_edit_case")) = "Y")
+			gSecurityAllowNewPatient = (sNullToEmpty(reader.Item("allow_new_patient")) = "Y")
+			gSecurityAllowEditPatient = (sNullToEmpty(reader.Item("allow_edit_patient")) = "Y")
+			gSecurityAllowPatientReports = (sNullToEmpty(reader.Item("allow_reports")) = "Y")
+			gSecurityAllowEditClinicalDecisions = (sNullToEmpty(reader.Item("allow_edit_clinical_decisions")) = "Y")
+			gSecurityAllowSeeClinicalDecisions = (sNullToEmpty(reader.Item("allow_see_clinical_decisions")) = "Y")
+			gSecurityAllowEditTransactions = (sNullToEmpty(reader.Item("allow_transaction_edit")) = "Y")
+			gSecurityAllowEditTransactionDate = (sNullToEmpty(reader.Item("allow_transaction_dt_edit")) = "Y")
+			gSecurityAllowEmployeeHours = (sNullToEmpty(reader.Item("allow_employee_hours_edit")) = "Y")
+			gSecurityAllowEditTransactionsFromAppointment = (sNullToEmpty(reader.Item("allow_transaction_frm_app_edit")) = "Y")
+			gDontAllowEmployeeScreenAccess = (sNullToEmpty(reader.Item("dont_allow_employee_access")) = "Y")
+			gDontAllowSecurityScreenAccess = (sNullToEmpty(reader.Item("dont_allow_security_access")) = "Y")
+			gDontAllowBillingCodesAccess = (sNullToEmpty(reader.Item("dont_allow_billing_codes_access")) = "Y")
+			gSecurityAllowEditTransactionsAlways = (sNullToEmpty(reader.Item("allow_transaction_edit_always")) = "Y")
 			reader.Close()
 		End If
 	End Sub

@@ -7,7 +7,7 @@ Partial Public Class swglobals
     'of the provider obtained from the provider table.
     Public Shared Sub GetProviderSignature(ByVal ProviderId As Integer, ByRef SignatureImage As Image,
                                     ByRef FirstName As String, ByRef LastName As String)
-        Dim objRdr As SqlDataReader
+        Dim objRdr As SqlDataReader = Nothing
         Dim objEx As Exception
         Dim sSQL As String
         Dim sFileName As String
@@ -48,7 +48,8 @@ Partial Public Class swglobals
                         ' Ordinal 1 is signature_image.
                         bArray = objRdr.Item(1)
                         Dim s As New System.IO.MemoryStream(bArray)
-                        SignatureImage = Image.FromStream(s)
+                        ' A copy, since an image read from a stream needs that stream open.
+                        SignatureImage = New Bitmap(Image.FromStream(s))
                         s.Close()
 
                         FirstName = sNullToEmpty(objRdr("first_name"))
@@ -59,6 +60,7 @@ Partial Public Class swglobals
             End If
             objRdr.Close()
         Catch objEx
+            If objRdr IsNot Nothing AndAlso Not objRdr.IsClosed Then objRdr.Close()
             MessageBox.Show("Error getting provider signature")
             MessageBox.Show(objEx.ToString)
         End Try
@@ -94,7 +96,7 @@ Partial Public Class swglobals
 
         sSQL = "select distrib_dt, transfer_to, trans_code, trans_amt, description, cpt_code "
         sSQL = sSQL & " from patient_claims a, insurance_payment_distribution b, patient_claims_payments c, patient_payment d "
-        sSQL = sSQL & " where a.claim_id = b.claim_id and a.patient_id = " & PatientId.ToString
+        sSQL = sSQL & " where a.claim_id = b.claim_id and b.payment_id = c.payment_id and a.patient_id = " & PatientId.ToString
         ' Only patient_payment rows with calc_level 0 are counted.
         sSQL = sSQL & " and a.claim_id = c.claim_id and c.payment_id = d.payment_id and d.calc_level = 0 "
         objRdr = dbHelper.ExecuteReader(gDBConnection2, CommandType.Text, sSQL)
@@ -102,7 +104,7 @@ Partial Public Class swglobals
         Do While objRdr.Read
             sCode = sNullToEmpty(objRdr.Item("trans_code"))
             sTo = sNullToEmpty(objRdr.Item("transfer_to"))
-            nAmount = decNullToZero(objRdr.GetDecimal(3))
+            nAmount = decNullToZero(objRdr.Item("trans_amt"))
 
             ' The amount is added only for codes that are not patient-side and for rows with no
             ' transfer or a transfer to Writeoff. RunningTotal is added to, never reset.
@@ -130,8 +132,7 @@ Partial Public Class swglobals
         sSQL = " select sum(deductible_amt) "
         sSQL = sSQL & " from patient_deductibles a, patient_payment b "
         sSQL = sSQL & " where a.patient_id = b.patient_id and a.payment_id = b.payment_id and b.reversed is null and a.patient_id = " & PatientId.ToString
-        ' CaseId 0 sums every case here, but the external deductible query below always filters on
-        ' case_id.
+        ' CaseId 0 sums every case, here and in the external deductible query below.
         If CaseId > 0 Then sSQL = sSQL & " and a.case_id = " & CaseId.ToString
         ' Format "u" cut to 10 characters gives yyyy-MM-dd, a literal that does not depend on
         ' culture.
@@ -147,7 +148,8 @@ Partial Public Class swglobals
         objRdr.Close()
 
         sSQL = "select sum(amt) from patient_external_deductibles "
-        sSQL = sSQL & " where patient_id = " & PatientId.ToString & " and case_id = " & CaseId.ToString
+        sSQL = sSQL & " where patient_id = " & PatientId.ToString
+        If CaseId > 0 Then sSQL = sSQL & " and case_id = " & CaseId.ToString
         sSQL = sSQL & " and effective_dt >= '" & FromDt.ToString("u").Substring(0, 10) & "' "
         If ToDt <> Nothing Then sSQL = sSQL & " and effective_dt <= '" & ToDt.ToString("u").Substring(0, 10) & "' "
         objRdr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sSQL)

@@ -645,7 +645,7 @@ Partial Public Class swglobals
         Dim statmsg As String
         statmsg = ""
 
-        statmsg = getPhysiotecResponse("https://v4.api.physiotec.ca/api/v3/?action=AddUser&entity=" & gPhysiotecEntityId & "&clm_id=" & gPhysiotecClmId & "&user_id=" & provider_id.ToString & "&lastname=" & last_name & "&firstname=" & first_name & "&email=xxxxxx&locale=xxxxxx", "", False, "POST")
+        statmsg = getPhysiotecResponse("https://v4.api.physiotec.ca/api/v3/?action=AddUser&entity=" & gPhysiotecEntityId & "&clm_id=" & gPhysiotecClmId & "&user_id=" & provider_id.ToString & "&lastname=" & Uri.EscapeDataString(last_name) & "&firstname=" & Uri.EscapeDataString(first_name) & "&email=xxxxxx&locale=xxxxxx", "", False, "POST")
 
         Return statmsg
 
@@ -701,7 +701,7 @@ Partial Public Class swglobals
         Dim statmsg As String
         statmsg = ""
 
-        statmsg = getPhysiotecResponse("https://v4.api.physiotec.ca/api/v3/?action=AddClient&entity=" & gPhysiotecEntityId & "&clm_id=" & gPhysiotecClmId & "&user_id=" & provider_id.ToString & "&client_id=" & patient_id.ToString & "&lastname=" & last_name & "&firstname=" & first_name & "&email=" & email & "", "", False, "POST")
+        statmsg = getPhysiotecResponse("https://v4.api.physiotec.ca/api/v3/?action=AddClient&entity=" & gPhysiotecEntityId & "&clm_id=" & gPhysiotecClmId & "&user_id=" & provider_id.ToString & "&client_id=" & patient_id.ToString & "&lastname=" & Uri.EscapeDataString(last_name) & "&firstname=" & Uri.EscapeDataString(first_name) & "&email=" & Uri.EscapeDataString(email) & "", "", False, "POST")
 
         Return statmsg
     End Function

@@ -44,6 +44,8 @@ Public Class BalanceTests
         EnterChargesAndPayment()
         Exec("update patient_payment_detail set amt = 110 where payment_id = 2")
         Exec("update patient_payment set reversed = 'Y' where payment_id = 3")
+        ' A payment line with no amount adds nothing.
+        Exec("insert into patient_payment_detail (payment_id, detail_id, cpt_code_id, amt, units) values (2, 2, 0, null, 1)")
         Dim balance As Decimal = 1, due As String = "unchanged"
         swglobals.CalculateCurrentBalance(1, balance, due)
         Assert.Equal(0D, balance)
@@ -72,12 +74,15 @@ Public Class BalanceTests
     Public Sub J15_InsuranceAdjustmentsDeductiblesAndCodes()
         Clear("patient_claims", "insurance_payment_distribution", "patient_claims_payments", "patient_payment", "patient_deductibles", "patient_external_deductibles")
         Exec("insert into patient_claims (claim_id, patient_id) values (1, 1)")
+        ' The claim holds two payments; each distribution counts once, with its own payment.
         Exec("insert into patient_claims_payments (claim_id, payment_id) values (1, 1)")
+        Exec("insert into patient_claims_payments (claim_id, payment_id) values (1, 2)")
         Exec("insert into patient_payment (payment_id, patient_id, case_id, payment_dt, calc_level) values (1, 1, 2, '3/1/2024', 0)")
-        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, trans_code, trans_amt, transfer_to) values (1, 1, 'PrimInsPayment', 40, null)")
-        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, trans_code, trans_amt, transfer_to) values (2, 1, 'PrimInsAdjust', 12.5, 'Writeoff')")
-        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, trans_code, trans_amt, transfer_to) values (3, 1, 'PatientResp', 20, null)")
-        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, trans_code, trans_amt, transfer_to) values (4, 1, 'TransferNextIns', 7, 'NextIns')")
+        Exec("insert into patient_payment (payment_id, patient_id, case_id, payment_dt, calc_level) values (2, 1, 2, '3/1/2024', 0)")
+        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, payment_id, trans_code, trans_amt, transfer_to) values (1, 1, 1, 'PrimInsPayment', 40, null)")
+        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, payment_id, trans_code, trans_amt, transfer_to) values (2, 1, 1, 'PrimInsAdjust', 12.5, 'Writeoff')")
+        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, payment_id, trans_code, trans_amt, transfer_to) values (3, 1, 1, 'PatientResp', 20, null)")
+        Exec("insert into insurance_payment_distribution (insurance_payment_distrib_id, claim_id, payment_id, trans_code, trans_amt, transfer_to) values (4, 1, 1, 'TransferNextIns', 7, 'NextIns')")
         Dim total As Decimal = 100
         swglobals.AdjustBalanceWithInsurance(1, total)
         Assert.Equal(152.5D, total)
@@ -261,6 +266,12 @@ Public Class SettingsTests
         swglobals.SetSecurity(0)
         Assert.True(swglobals.gSecurityAllowEditVisit)
         Assert.False(swglobals.gDontAllowBillingCodesAccess)
+        ' A right of the user before is not kept by the next user, whose profile lacks it.
+        Exec("insert into security (security_id, name, allow_transaction_edit_always) values (4, 'Billing', 'Y')")
+        swglobals.SetSecurity(4)
+        Assert.True(swglobals.gSecurityAllowEditTransactionsAlways)
+        swglobals.SetSecurity(3)
+        Assert.False(swglobals.gSecurityAllowEditTransactionsAlways)
     End Sub
 
     <Fact>

@@ -60,7 +60,7 @@ Public Class ClinicalTests
         Exec("insert into patient (patient_id, last_name, first_name, date_of_birth) values (2, 'Young', 'Bea', '6/1/2000')")
         swglobals.gnCurrentPatientId = 2
         Assert.Empty(swglobals.RunClinicalDecisions(2))
-        swglobals.gnCurrentPatientId = 1
+        ' Patient 1 is asked about while patient 2 is still on screen.
         Assert.Equal(New Object() {"3"}, swglobals.RunClinicalDecisions(1).ToArray())
         Assert.Equal("N", Scalar("select dismissed from clinical_decisions_status where patient_id = 1 and decision_id = 3"))
     End Sub
@@ -77,8 +77,18 @@ Public Class ClinicalTests
         Exec("insert into diagnostic_codes (diagnostic_id, code) values (12, 'E11.9')")
         Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (3, 12)")
         Exec("insert into patient_lab_results (patient_id, test_name, test_result_value, numeric_result, test_date) values (1, 'A1C', '8.1', 'Y', '6/1/2024')")
+        ' Rule 6: one lab test with no and_or, which the patient's result misses. Rule 7: a
+        ' diagnosis of 2023, with no dates of its own after rule 5's 2024 range.
+        Exec("insert into clinical_decisions (decision_id, status, rule_type) values (6, 'Active', 'Decision')")
+        Exec("insert into clinical_decisions_laboratory (decision_id, test_name, measure, value) values (6, 'LDL', '>', 100)")
+        Exec("insert into patient_lab_results (patient_id, test_name, test_result_value, numeric_result, test_date) values (1, 'LDL', '90', 'Y', '6/1/2024')")
+        Exec("insert into clinical_decisions (decision_id, status, rule_type) values (7, 'Active', 'Decision')")
+        Exec("insert into clinical_decisions_conditions (decision_id, diagnosis_code_id) values (7, 13)")
+        Exec("insert into visits (visit_id, patient_id, visit_date) values (4, 1, '5/1/2023')")
+        Exec("insert into diagnostic_codes (diagnostic_id, code) values (13, 'M54.5')")
+        Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (4, 13)")
         swglobals.gnCurrentPatientId = 1
-        Assert.Equal(New Object() {"4", "5"}, swglobals.RunClinicalDecisions(1).ToArray())
+        Assert.Equal(New Object() {"4", "5", "7"}, swglobals.RunClinicalDecisions(1).ToArray())
     End Sub
 
     <Fact>

@@ -17,6 +17,9 @@ Public Class NetworkJobsTests
         Assert.Contains("""status"": ""ok""", swglobals.AddPhysiotecUserProcess(7, "Ann", "Smith"))
         Assert.Contains("""client_id"": ""12""", swglobals.AddPhysiotecClient(7, 12, "Jane", "Doe", "jane@example.org"))
         Assert.Matches("^https://v4\.api\.physiotec\.ca/link/7/12\?page=client_detail&key=[0-9a-f]{32}$", swglobals.LogUserLink(7, 12))
+        ' Names go into the query string whole, an ampersand included.
+        swglobals.AddPhysiotecUser(8, "Ann", "Smith & Jones")
+        Assert.Contains("""name"": ""Ann Smith & Jones""", swglobals.getPhysiotecResponse("https://v4.api.physiotec.ca/api/v3/?action=GetUsers&entity=1&clm_id=1", "", False, "GET"))
     End Sub
 
     <Fact>

@@ -249,6 +249,14 @@ Public Class NoteJobsTests
         swglobals.GetProviderSignature(3, signature, first, last)
         Assert.Equal(New Size(3, 2), signature.Size)
         Assert.Equal("Jones", last)
+        ' Bytes that are no picture: the error is shown, and the connection stays usable.
+        Exec("insert into providers (provider_id, first_name, last_name, signature_image) values (4, 'Cy', 'Lee', decode('0102', 'hex'))")
+        Using closer As Timer = WindowJobsTests.CloseMessageBoxes()
+            swglobals.GetProviderSignature(4, signature, first, last)
+        End Using
+        signature = Nothing
+        swglobals.GetProviderSignature(3, signature, first, last)
+        Assert.NotNull(signature)
 
         ' No provider: the picker lists slot 5 and the user picks Bo Jones. The dialog runs on a
         ' thread of its own, so no message left from another test's window can end it.
@@ -318,7 +326,8 @@ Public Class NoteJobsTests
         Exec("insert into clinical_decisions_assign (decision_id, security_id) values (6, 2)")
         Exec("insert into clinical_decisions_assign (decision_id, security_id) values (7, 2)")
         swglobals.gSecurityId = 2
-        swglobals.gnCurrentPatientId = 1
+        ' Patient 1 is asked about while another patient is on screen.
+        swglobals.gnCurrentPatientId = 2
         Assert.Equal(New Object() {"6"}, swglobals.RunClinicalDecisions2(1, New ArrayList).ToArray())
         Assert.Equal(1, Scalar("select count(*) from clinical_decisions_status where decision_id = 6 and patient_id = 1"))
         ' Shown again from its status row until dismissed.

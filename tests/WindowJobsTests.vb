@@ -101,6 +101,10 @@ Public Class WindowJobsTests
         Dim info As swglobals.structPatientEnvironmentVariables = CType(page.Tag, swglobals.structPatientEnvironmentVariables)
         Assert.Equal(42, info.gnCurrentPatientId)
         Assert.Equal("Doe, Jane", info.lblCurrentPatientText)
+        ' Another screen of the same patient, given no tab name, goes to that patient's tab.
+        info.OpenFormsType.Add("Summary")
+        swglobals.CreateFormOnTabPage(New Form With {.Name = "Notes"}, Nothing, 42)
+        Assert.Same(page, swglobals.gMdiMainTab.SelectedTab)
     End Sub
 
     <Fact>
