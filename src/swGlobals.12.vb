@@ -121,7 +121,7 @@ Partial Public Class swglobals
     ''' </summary>
     Public Shared Sub ExportCheckinToExternalSystems(ByVal PatientId As Integer, ByVal CaseId As Integer)
         Dim sSQL As String
-        Dim dataReader As SqlDataReader
+        Dim dataReader As SqlDataReader = Nothing
         Dim nEclipse_patient_id As Integer
         Dim sExportPath As String
         Dim sFileName As String = "KioskArrived.txt"
@@ -204,6 +204,7 @@ Partial Public Class swglobals
             file.Close()
 
         Catch ex As Exception
+            If dataReader IsNot Nothing AndAlso Not dataReader.IsClosed Then dataReader.Close()
             LogErrorToFile("ExportCheckinToExternalSystems: " & ex.ToString)
         End Try
     End Sub
@@ -333,7 +334,7 @@ Partial Public Class swglobals
                 AuditInsert(ScreenId, PatientId, CaseId, CInt(VisitIdToDelete), "Delete Visit", "Delete Visit: " & VisitDateToDelete, "visits", "", "D")
             End If
         Catch ex As Exception
-
+            GlobalErrorHandler(ex)
         End Try
 
     End Sub
@@ -396,12 +397,12 @@ Partial Public Class swglobals
                 sCheckInDate = "'" & checkInTime.ToString("u").Substring(0, 10) & "'"
                 ' With an explicit time only the date part is kept. A second check-in for the same
                 ' patient and case on the same day is skipped, whatever its status.
-                sSQL = " if not exists (select * from checked_in where patient_id = " & PatientId.ToString & " and case_id = " & CaseId.ToString & " and create_dt =" & sCheckInDate & " ) "
+                sSQL = " if not exists (select * from checked_in where patient_id = " & PatientId.ToString & " and isnull(case_id, 0) = isnull(" & sCaseId & ", 0) and create_dt =" & sCheckInDate & " ) "
             Else
                 sCheckInDate = "dbo.offsetdate(" & gTimeOffset.ToString & ")"
                 ' Without an explicit time, a check-in is skipped while any CheckedIn row is still
                 ' open for this patient and case.
-                sSQL = " if not exists (select * from checked_in where patient_id = " & PatientId.ToString & " and case_id = " & CaseId.ToString & " and status = 'CheckedIn') "
+                sSQL = " if not exists (select * from checked_in where patient_id = " & PatientId.ToString & " and isnull(case_id, 0) = isnull(" & sCaseId & ", 0) and status = 'CheckedIn') "
             End If
 
             sSQL = sSQL & " insert into checked_in (patient_id, case_id, provider_id, visit_type_id, room_id, appointment_id, status, create_dt, office_id) "
@@ -416,7 +417,7 @@ Partial Public Class swglobals
             ' the one for CaseId.
             sSQL = " update checked_in set status = 'CheckedOut', checked_out_dt = " & sCheckOutDate & " where patient_id = " & PatientId.ToString & " and status = 'CheckedIn' "
         ElseIf State = "Remove" Then
-            sSQL = " delete from checked_in where patient_id = " & PatientId.ToString & " and appointment_id = " & sAppointmentId
+            sSQL = " delete from checked_in where patient_id = " & PatientId.ToString & " and isnull(appointment_id, 0) = isnull(" & sAppointmentId & ", 0)"
         End If
 
         If sSQL = "" Then

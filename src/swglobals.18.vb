@@ -182,8 +182,8 @@ Partial Public Class swglobals
 
             rstPatResp.Close()
 
-            ' i is never reset between credits. Each payment id in aClaimPayIds therefore has its
-            ' claim recalculated once, after the first credit whose pass reaches it.
+            ' Every payment id queued so far has its claim recalculated after each credit.
+            i = 0
             While i < aClaimPayIds.Count
                 nPaymentId = CInt(aClaimPayIds(i))
                 Dim claimid As Integer = 0
@@ -306,13 +306,25 @@ Partial Public Class swglobals
                     End If
                 End If
             Else
-                ' AdjustAmt is subtracted once for each distribution row, from that row's source
-                ' credit.
+                ' AdjustAmt is taken once, from the first distribution row's source credit, and
+                ' paid to this detail line through that distribution.
                 sSQL = "update patient_payment_detail "
                 sSQL = sSQL + " set unused_payment_amt = isnull(unused_payment_amt,0) - " & AdjustAmt.ToString
                 sSQL = sSQL + " where payment_id = " & nPatInsPaymentId.ToString
                 sSQL = sSQL + " and detail_id = " & nPatInsDetailId.ToString
                 dbHelper.ExecuteNonQuery(gDBConnection2, CommandType.Text, sSQL)
+
+                sSQL = "update insurance_payment_distribution "
+                sSQL = sSQL + " set trans_amt = isnull(trans_amt,0) + " & AdjustAmt.ToString
+                sSQL = sSQL + " where insurance_payment_distrib_id = " & nInsurancePaymentDistribId.ToString
+                dbHelper.ExecuteNonQuery(gDBConnection2, CommandType.Text, sSQL)
+
+                sSQL = "update patient_payment_detail "
+                sSQL = sSQL + " set pat_balance = isnull(pat_balance,0) - " & AdjustAmt.ToString & ", pat_payments = isnull(pat_payments,0) + " & AdjustAmt.ToString
+                sSQL = sSQL + " where payment_id = " & PaymentId.ToString
+                sSQL = sSQL + " and detail_id = " & DetailId.ToString
+                dbHelper.ExecuteNonQuery(gDBConnection2, CommandType.Text, sSQL)
+                Exit While
             End If
         End While
 

@@ -11,7 +11,7 @@ Public Class swglobals
     Public Declare Function GetSystemMetrics Lib "user32.dll" Alias "GetSystemMetrics" (ByVal Index As Integer) As Integer
 
     Private Declare Function SetWindowLong Lib "user32.dll" Alias "SetWindowLong" (ByVal hwnd As IntPtr, _
-           ByVal index As Integer, ByVal val As Long) As Long
+           ByVal index As Integer, ByVal val As Integer) As Integer
 
     Public Const DBName As String = "chirowrite"
     Public Const DBUserId As String = "sa"
@@ -954,9 +954,10 @@ Public Class swglobals
             If sTable = "case_type" Then
                 If swglobals.sNullToEmpty(dr("picture_path")) <> Nothing And swglobals.sNullToEmpty(dr("picture_path")) <> "" Then
                     If System.IO.File.Exists(swglobals.sNullToEmpty(dr("picture_path"))) Then
+                        Dim filestr As IO.FileStream = Nothing
                         Try
 
-                            Dim filestr As New IO.FileStream(swglobals.sNullToEmpty(dr("picture_path")), IO.FileMode.Open, IO.FileAccess.Read)
+                            filestr = New IO.FileStream(swglobals.sNullToEmpty(dr("picture_path")), IO.FileMode.Open, IO.FileAccess.Read)
                             Dim img As System.Drawing.Image
                             img = Bitmap.FromStream(filestr)
                             filestr.Close()
@@ -964,6 +965,7 @@ Public Class swglobals
                             gCaseImages.Add(img)
 
                         Catch ex As Exception
+                            If filestr IsNot Nothing Then filestr.Close()
                             gCaseImages.Add(Nothing)
 
                         End Try
@@ -1375,6 +1377,7 @@ Public Class swglobals
 
         Catch ex As Exception
             GlobalErrorHandler(ex)
+            Return False
         End Try
         Return True
     End Function

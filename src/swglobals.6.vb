@@ -183,6 +183,7 @@ Partial Public Class swglobals
                             End If
                         Catch ex As Exception
                             ' Any load failure is silent and leaves a Nothing entry.
+                            If Not fs Is Nothing Then fs.Dispose()
                             gCaseImages.Add(Nothing)
                         End Try
 

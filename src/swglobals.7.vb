@@ -13,8 +13,8 @@ Partial Public Class swglobals
     ''' <summary>
     ''' Copies a prior visit into a new visit, or into VisitIdToOverlayOn when it is greater than 0.
     ''' Each gSQL_ template gets plain text replacement of visit_id_old, visit_id_new and
-    ''' visit_date_new. No transaction is opened here, and errors go to GlobalErrorHandler, so
-    ''' statements that ran before a failure are not undone here.
+    ''' visit_date_new. No transaction is opened here, and errors go to GlobalErrorHandler and
+    ''' return False, so statements that ran before a failure are not undone here.
     ''' </summary>
     Public Shared Function CopyPriorVisit(ByVal VisitIdToCopy As Integer, ByVal VisitIdToOverlayOn As Integer) As Boolean
         Dim CopyPriorVisitSuccessful As Boolean = False
@@ -194,7 +194,7 @@ Partial Public Class swglobals
 
             ' In ScenarioAll or overlay mode, large text is copied after the other tables instead,
             ' at the end of the method.
-            If gComplaintCopyLevel <> "ScenarioAll" And (gCopyMriResults Or gCopyXrayResults) Then
+            If gComplaintCopyLevel <> "ScenarioAll" And VisitIdToOverlayOn = 0 And (gCopyMriResults Or gCopyXrayResults) Then
                 dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sqlVisits1Text)
             End If
 
@@ -240,12 +240,13 @@ Partial Public Class swglobals
                 dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sqlVisit2)
                 dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sqlVisits1Text)
             End If
+            CopyPriorVisitSuccessful = True
 
         Catch ex As Exception
             GlobalErrorHandler(ex)
         End Try
 
-        Return True
+        Return CopyPriorVisitSuccessful
     End Function
 
     ''' <summary>
@@ -517,38 +518,40 @@ Partial Public Class swglobals
         ' gDBConnection1, and this reader stays open for the whole loop.
         rdr = dbHelper.ExecuteReader(gDBConnection2, CommandType.Text, sql)
 
-        While rdr.Read
-            oldComplaintId = rdr.GetInt32(4)
-            newComplaintId = GetKey("patient_complaints", "complaint_id")
+        Try
+            While rdr.Read
+                oldComplaintId = rdr.GetInt32(4)
+                newComplaintId = GetKey("patient_complaints", "complaint_id")
 
-            sqlPatientComplaints = "insert into patient_complaints (patient_id,case_id,visit_id,image_areas_id,complaint_id,sequence_no,feeling_today,assessment_today,location,pain_level,pain_type,body_side"
-            sqlPatientComplaintsSelect = "select patient_id,case_id," + NewVisitId.ToString() + ",image_areas_id," + newComplaintId.ToString() + ",sequence_no,feeling_today,assessment_today,location,pain_level,pain_type,body_side"
+                sqlPatientComplaints = "insert into patient_complaints (patient_id,case_id,visit_id,image_areas_id,complaint_id,sequence_no,feeling_today,assessment_today,location,pain_level,pain_type,body_side"
+                sqlPatientComplaintsSelect = "select patient_id,case_id," + NewVisitId.ToString() + ",image_areas_id," + newComplaintId.ToString() + ",sequence_no,feeling_today,assessment_today,location,pain_level,pain_type,body_side"
 
-            ' The levels "All" and "ScenarioAll" add the detailed columns and the detail rows. Any
-            ' other level copies only the basic columns.
-            If gComplaintCopyLevel = "All" Or gComplaintCopyLevel = "ScenarioAll" Then
-                sqlPatientComplaints = sqlPatientComplaints + ",onset,severity,frequency,overall_comments,onset_comments,pallative_comments,provocative_comments,quality_comments,radiating_comments,site_comments,timing_comments,side_effects_comments,specifics_comments, original_complaint_id"
-                sqlPatientComplaintsSelect = sqlPatientComplaintsSelect + ",onset,severity,frequency,overall_comments,onset_comments,pallative_comments,provocative_comments,quality_comments,radiating_comments,site_comments,timing_comments,side_effects_comments,specifics_comments, original_complaint_id"
-            End If
+                ' The levels "All" and "ScenarioAll" add the detailed columns and the detail rows. Any
+                ' other level copies only the basic columns.
+                If gComplaintCopyLevel = "All" Or gComplaintCopyLevel = "ScenarioAll" Then
+                    sqlPatientComplaints = sqlPatientComplaints + ",onset,severity,frequency,overall_comments,onset_comments,pallative_comments,provocative_comments,quality_comments,radiating_comments,site_comments,timing_comments,side_effects_comments,specifics_comments, original_complaint_id"
+                    sqlPatientComplaintsSelect = sqlPatientComplaintsSelect + ",onset,severity,frequency,overall_comments,onset_comments,pallative_comments,provocative_comments,quality_comments,radiating_comments,site_comments,timing_comments,side_effects_comments,specifics_comments, original_complaint_id"
+                End If
 
-            sqlPatientComplaints = sqlPatientComplaints + ",row_version) "
-            ' Filtering by both visit and old complaint id makes each statement copy exactly that
-            ' one row.
-            sqlPatientComplaintsSelect = sqlPatientComplaintsSelect + ",1 from patient_complaints where visit_id = " + VisitIdToCopy.ToString() + " and complaint_id = " + oldComplaintId.ToString()
-            sql = sqlPatientComplaints + " " + sqlPatientComplaintsSelect
-            dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sql)
-
-            If gComplaintCopyLevel = "All" Or gComplaintCopyLevel = "ScenarioAll" Then
-                sqlPatientComplaintsDetail = "insert into patient_complaints_detail (complaint_id,option_id,option_type_id,row_version)"
-                ' Detail rows are re-pointed at the new complaint_id.
-                sqlPatientComplaintsDetailSelect = "select " + newComplaintId.ToString() + ",option_id,option_type_id,1 from patient_complaints_detail where complaint_id = " + oldComplaintId.ToString()
-                sql = sqlPatientComplaintsDetail + " " + sqlPatientComplaintsDetailSelect
+                sqlPatientComplaints = sqlPatientComplaints + ",row_version) "
+                ' Filtering by both visit and old complaint id makes each statement copy exactly that
+                ' one row.
+                sqlPatientComplaintsSelect = sqlPatientComplaintsSelect + ",1 from patient_complaints where visit_id = " + VisitIdToCopy.ToString() + " and complaint_id = " + oldComplaintId.ToString()
+                sql = sqlPatientComplaints + " " + sqlPatientComplaintsSelect
                 dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sql)
-            End If
 
-        End While
+                If gComplaintCopyLevel = "All" Or gComplaintCopyLevel = "ScenarioAll" Then
+                    sqlPatientComplaintsDetail = "insert into patient_complaints_detail (complaint_id,option_id,option_type_id,row_version)"
+                    ' Detail rows are re-pointed at the new complaint_id.
+                    sqlPatientComplaintsDetailSelect = "select " + newComplaintId.ToString() + ",option_id,option_type_id,1 from patient_complaints_detail where complaint_id = " + oldComplaintId.ToString()
+                    sql = sqlPatientComplaintsDetail + " " + sqlPatientComplaintsDetailSelect
+                    dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sql)
+                End If
 
-        rdr.Close()
+            End While
+        Finally
+            rdr.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -616,9 +619,9 @@ Partial Public Class swglobals
                 dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, query)
                 If gSystemDebugLevel > 0 Then sw.WriteLine("After Execute")
                 ' Drops foundAt + 23 characters: the foundAt - 1 before the marker, the
-                ' 23-character marker, and one more character after it. With the marker at
-                ' position 11, 34 characters go.
-                sql = sql.Remove(0, foundAt + endChar.Length)
+                ' 23-character marker, and one more character after it, if there is one. With the
+                ' marker at position 11, 34 characters go.
+                sql = sql.Remove(0, Math.Min(foundAt + endChar.Length, sql.Length))
                 foundAt = InStr(sql, endChar)
 
                 If gSystemDebugLevel > 0 Then

@@ -179,6 +179,22 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
+    Public Sub J16_TwoCreditsOnOneLine()
+        EnterResponsibility()
+        Exec("update patient_payment_detail set pat_balance = 0 where payment_id = 1")
+        Exec("update patient_payment_detail set unused_payment_amt = 5 where payment_id = 5")
+        Exec("insert into patient_payment (payment_id, patient_id, case_id, payment_dt, calc_level) values (6, 1, 2, '3/12/2024', 1)")
+        Exec("insert into patient_payment_detail (payment_id, detail_id, cpt_code_id, amt, units, unused_payment_amt) values (6, 1, 0, 5, 1, 5)")
+        swglobals.ApplyUnusedPatientPaymentToPatientResponsibility(1, 2, True, False, 0)
+        Assert.Equal({10D, 10D}, {Detail("pat_payments", 3), CDec(Scalar("select pat_payments from patient_claims where claim_id = 7"))})
+        ' A raised responsibility is paid once, from the first credit, through its distribution.
+        Exec("update patient_payment_detail set unused_payment_amt = 10 where payment_id in (5, 6)")
+        swglobals.AdjustPatientPaymentToPatientResponsibility(3, 1, "Increase", #3/13/2024#, 4D)
+        Assert.Equal({6D, 10D, 14D, 6D}, {Detail("unused_payment_amt", 5), Detail("unused_payment_amt", 6), Detail("pat_payments", 3), Detail("pat_balance", 3)})
+        Assert.Equal(9D, CDec(Scalar("select trans_amt from insurance_payment_distribution where payment_id = 3 and orig_payment_id = 5")))
+    End Sub
+
+    <Fact>
     Public Sub J16_NegativeResponsibilityOffsetsTheClaimsOtherLines()
         EnterResponsibility()
         Exec("update patient_payment_detail set pat_balance = -8 where payment_id = 3")

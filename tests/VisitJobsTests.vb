@@ -36,6 +36,12 @@ Public Class VisitJobsTests
         Assert.Equal("M54.5", Scalar("select notes from phys_exam_diagnosis where visit_id = 4"))
         Assert.Equal("low back", Scalar("select location from patient_complaints where visit_id = 4 and complaint_id = 9"))
         Assert.Equal(30, Scalar("select option_id from patient_complaints_detail where complaint_id = 9"))
+        ' A statement that fails ends the copy, which says so.
+        swglobals.gSQL_soap = "insert into no_such_table values (visit_id_new)"
+        Using closer As Timer = WindowJobsTests.CloseMessageBoxes()
+            Assert.False(swglobals.CopyPriorVisit(3, 0))
+        End Using
+        swglobals.gSQL_soap = swglobals.BuildVisitCopySql("soap")
     End Sub
 
     <Fact>
@@ -113,6 +119,11 @@ Public Class VisitJobsTests
         swglobals.CreateChiroWriteCheckin(1, 2, 4, 5, 20, 3, "Out")
         Assert.Equal("CheckedOut", Scalar("select status from checked_in"))
         swglobals.CreateChiroWriteCheckin(1, 2, 4, 5, 20, 3, "Remove")
+        ' A walk-in with no case and no appointment is checked in once, and removed.
+        swglobals.CreateChiroWriteCheckin(6, 0, 4, 5, 0, 3, "In")
+        swglobals.CreateChiroWriteCheckin(6, 0, 4, 5, 0, 3, "In")
+        Assert.Equal(1, Scalar("select count(*) from checked_in"))
+        swglobals.CreateChiroWriteCheckin(6, 0, 4, 5, 0, 3, "Remove")
         Assert.Equal(0, Scalar("select count(*) from checked_in"))
     End Sub
 
