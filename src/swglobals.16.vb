@@ -360,14 +360,14 @@ Partial Public Class swglobals
 		last_dt = last_dt.AddDays(1)
 
 		Dim strqueryStartDate As String = "" & last_dt.ToString("u").Substring(0, 10) & ""
-		Dim strqueryEndDate As String = "" & next_dt.ToString("u").Substring(0, 10) & ""
+		Dim strqueryEndDate As String = "" & next_dt.AddDays(1).ToString("u").Substring(0, 10) & ""
 		Dim strPatientId As String = patient_id.ToString
 
 		Dim sSql As String = "SELECT apt.appointment_id, apts.description "
 		sSql += "FROM appointments apt, appointment_status apts "
 		sSql += "WHERE apt.patient_id = " & strPatientId.ToString & " "
 		sSql += "AND apt.start_dt >= '" & strqueryStartDate & "' "
-		sSql += "AND apt.start_dt <= '" & strqueryEndDate & "' "
+		sSql += "AND apt.start_dt < '" & strqueryEndDate & "' "
 		sSql += "AND apts.status_id = apt.status_id "
 		sSql += "AND (apts.description <> null OR apts.description <> 'Cancelled') "
 
@@ -385,14 +385,14 @@ Partial Public Class swglobals
 		Dim ReturnValue As Integer = 0
 
 		Dim strqueryStartDate As String = "" & last_dt.ToString("u").Substring(0, 10) & ""
-		Dim strqueryEndDate As String = "" & next_dt.ToString("u").Substring(0, 10) & ""
+		Dim strqueryEndDate As String = "" & next_dt.AddDays(1).ToString("u").Substring(0, 10) & ""
 		Dim strPatientId As String = patient_id.ToString
 
 		Dim sSql As String = "SELECT apt.appointment_id, apts.description "
 		sSql += "FROM appointments apt, appointment_status apts "
 		sSql += "WHERE apt.patient_id = " & strPatientId.ToString & " "
 		sSql += "AND apt.start_dt >= '" & strqueryStartDate & "' "
-		sSql += "AND apt.start_dt <= '" & strqueryEndDate & "' "
+		sSql += "AND apt.start_dt < '" & strqueryEndDate & "' "
 		sSql += "AND apts.status_id = apt.status_id "
 		sSql += "AND (apts.description <> null OR apts.description <> 'Cancelled') "
 
@@ -410,14 +410,14 @@ Partial Public Class swglobals
 		Dim ReturnValue As Boolean = False
 
 		Dim strqueryStartDate As String = "" & last_dt.ToString("u").Substring(0, 10) & ""
-		Dim strqueryEndDate As String = "" & next_dt.ToString("u").Substring(0, 10) & ""
+		Dim strqueryEndDate As String = "" & next_dt.AddDays(1).ToString("u").Substring(0, 10) & ""
 		Dim strPatientId As String = patient_id.ToString
 
 		Dim sSql As String = "SELECT apt.appointment_id, apts.description "
 		sSql += "FROM appointments apt, appointment_status apts "
 		sSql += "WHERE apt.patient_id = " & strPatientId.ToString & " "
 		sSql += "AND apt.start_dt >= '" & strqueryStartDate & "' "
-		sSql += "AND apt.start_dt <= '" & strqueryEndDate & "' "
+		sSql += "AND apt.start_dt < '" & strqueryEndDate & "' "
 		sSql += "AND apts.status_id = apt.status_id "
 		sSql += "AND (apts.description <> null OR apts.description <> 'Cancelled') "
 

@@ -1099,10 +1099,10 @@ Public Class swglobals
             Exit Sub
         End If
 
-        clientRect = New Rectangle(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height)
+        clientRect = e.ClipRectangle
         Dim lgBrush As New System.Drawing.Drawing2D.LinearGradientBrush(clientRect, colorFrom, colorTo, lMode)
         brush = lgBrush
-        e.Graphics.FillRectangle(brush, 0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height)
+        e.Graphics.FillRectangle(brush, e.ClipRectangle)
         lgBrush.Dispose()
         brush.Dispose()
     End Sub
@@ -1637,7 +1637,7 @@ Public Class swglobals
     Public Shared Function DisplayDailyLiving(ByVal ScreenId As Integer, ByVal ctl1 As Control, ByVal ctl2 As Control, ByVal ctl3 As Control, ByVal ctl4 As Control, ByVal ctl5 As Control, ByVal ctl6 As Control)
 
         Dim nIndex As Integer
-        While nIndex < gDailyLivingText.GetUpperBound(0)
+        While nIndex <= gDailyLivingText.GetUpperBound(0)
             If gDailyLivingText(nIndex).ScreenId = ScreenId Then
                 If gDailyLivingText(nIndex).sStatement1 <> "" Then
                     ctl1.Text = gDailyLivingText(nIndex).sStatement1
@@ -1676,7 +1676,7 @@ Public Class swglobals
     End Function
 
     Public Shared Sub SetBalloonStyle(ByVal toolTip As ToolTip)
-        If Environment.OSVersion.Version.Minor <> 0 Then
+        If Environment.OSVersion.Version >= New Version(5, 1) Then
             Dim window As NativeWindow = GetNativeWindow(toolTip)
             ' Windows XP or higher
             SetWindowLong(window.Handle, GWL_STYLE, WS_POPUP Or TTS_NOFADE Or TTS_BALLOON)
@@ -1986,7 +1986,7 @@ Public Class swglobals
         Dim sOnset As String
         AreaComplaints.FullTextNoNewline = ""
 
-        If onset = "1/1/0001" Then
+        If onset = "1/1/0001" Or onset = Date.MinValue.ToShortDateString Then
             onset = ""
         End If
 

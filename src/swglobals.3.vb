@@ -934,9 +934,9 @@ Partial Public Class swglobals
         ComboBoxValues(DataTypeChosen).nCodeValue = New Long() {}
         ComboBoxValues(DataTypeChosen).Description = New String() {}
 
-        ' The Active filter is added after the Type filter, and the order stays by description
-        ' as in the first load of slot 23.
-        SelectComboBoxValuesWhere(DataTypeChosen, "alert_types", FieldNameClause, MasterTableName, DataType.DT_Number, SortBy, whereClause & " and status='Active'", "description")
+        ' The Active filter is added after the Type filter, if any, and the order stays by
+        ' description as in the first load of slot 23.
+        SelectComboBoxValuesWhere(DataTypeChosen, "alert_types", FieldNameClause, MasterTableName, DataType.DT_Number, SortBy, If(whereClause = "", "", whereClause & " and ") & "status='Active'", "description")
 
     End Sub
 

@@ -325,7 +325,7 @@ Partial Public Class swglobals
         ' and fraction 1,073,741,824 (a quarter of 2^32).
         Dim currentTicks As ULong = Convert.ToUInt64((DateTime.Now.ToUniversalTime() - epoch).Ticks)
 
-        Dim integerPortion As ULong = CULng((CDbl(currentTicks)) / ticksPersecond)
+        Dim integerPortion As ULong = currentTicks \ CULng(ticksPersecond)
         Dim maskedPortion As ULong = Convert.ToUInt64(((currentTicks Mod ticksPersecond) * 4294967296) / (ticksPersecond))
 
         Dim IntegerPortionBytes As [Byte]() = System.BitConverter.GetBytes(integerPortion)

@@ -473,8 +473,7 @@ Partial Public Class swglobals
 
 
     ''' <summary>
-    ''' The gradient is sized to the clip rectangle and drawn from the origin, not from the clip
-    ''' rectangle's position.
+    ''' The gradient is sized to the clip rectangle and drawn over it.
     ''' </summary>
     Public Shared Sub DrawGradientFromPaint(ByVal e As PaintEventArgs, _
                                             ByVal lMode As Drawing2D.LinearGradientMode)
@@ -501,13 +500,13 @@ Partial Public Class swglobals
             Exit Sub
         End If
 
-        Dim rect As New Rectangle(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height)
+        Dim rect As Rectangle = e.ClipRectangle
 
         Dim myLgBrush As New Drawing2D.LinearGradientBrush(rect, cStart, cEnd, lMode)
 
         Dim ltBrush As Brush = myLgBrush
 
-        e.Graphics.FillRectangle(ltBrush, 0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height)
+        e.Graphics.FillRectangle(ltBrush, e.ClipRectangle)
 
         myLgBrush.Dispose()
         ltBrush.Dispose()

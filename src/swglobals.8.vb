@@ -128,7 +128,7 @@ Partial Public Class swglobals
         Dim i As Integer
         ' The new size comes from the array's current length, so the array must already exist
         ' before this runs, and calling again scales from the already-grown array. Example: 19
-        ' elements and 3 languages other than id 1 gives ReDim(18 * 3), 55 slots.
+        ' elements and 3 languages other than id 1, plus language 1, gives ReDim(18 * 4), 73 slots.
         i = gDailyLivingText.Length - 1
         sqlstr = "select count(language_id) from language where language_id!=1"
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sqlstr)
@@ -139,7 +139,7 @@ Partial Public Class swglobals
 
         ' Rows are written one after another from slot 0. If both tables together return more rows
         ' than this holds, the loop throws IndexOutOfRangeException.
-        ReDim gDailyLivingText(i * iLangCount)
+        ReDim gDailyLivingText(i * (iLangCount + 1))
         sqlstr = "select screen_id, statement_1, statement_2, statement_3, statement_4, statement_5, statement_6, screen_data, language_id from daily_living_text "
 
         ' Union all keeps every row from both tables, duplicates included, in one array.
@@ -193,7 +193,7 @@ Partial Public Class swglobals
         Dim sqlstr As String
         Dim i As Integer
         ' Same sizing rule as LoadDailyLiving: the upper bound is (current length - 1) times the
-        ' number of languages other than id 1.
+        ' number of languages, id 1 included.
         i = gDailyLivingText1To10.Length - 1
         sqlstr = "select count(language_id) from language where language_id!=1"
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sqlstr)
@@ -202,7 +202,7 @@ Partial Public Class swglobals
         End If
         dr.Close()
 
-        ReDim gDailyLivingText1To10(i * iLangCount)
+        ReDim gDailyLivingText1To10(i * (iLangCount + 1))
         sqlstr = "select screen_id, question1, low_text, high_text, screen_data, language_id from daily_living_1_to_10_text "
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sqlstr)
         While dr.Read()
@@ -222,7 +222,7 @@ Partial Public Class swglobals
 
         Dim ch() As Char = {Convert.ToChar("~")}
         ' Language-1 pass: sets the base wording and hides each control whose statement is empty.
-        While iCount < gDailyLivingText.GetUpperBound(0)
+        While iCount <= gDailyLivingText.GetUpperBound(0)
             If gDailyLivingText(iCount).ScreenId = ScreenId And gDailyLivingText(iCount).LanguageId = 1 Then
                 If gDailyLivingText(iCount).sScreenData <> "" Then
                     ' sScreenData is split on "~" and needs at least three parts. For
@@ -271,7 +271,7 @@ Partial Public Class swglobals
         ' after the language-1 pass, so translated text and column names overwrite the English
         ' ones.
         If gRunAsKiosk And gnCurrentPatientLanguageId > 1 Then
-            While iCount < gDailyLivingText.GetUpperBound(0)
+            While iCount <= gDailyLivingText.GetUpperBound(0)
                 If gDailyLivingText(iCount).ScreenId = ScreenId Then
                     If gDailyLivingText(iCount).LanguageId = gnCurrentPatientLanguageId Then
                         If gDailyLivingText(iCount).sScreenData <> "" Then
@@ -335,7 +335,7 @@ Partial Public Class swglobals
         ' here.
         If QuestionNo > 1 Then ScreenId += QuestionNo
 
-        While iCount < gDailyLivingText1To10.GetUpperBound(0)
+        While iCount <= gDailyLivingText1To10.GetUpperBound(0)
             If gDailyLivingText1To10(iCount).ScreenId = ScreenId And gDailyLivingText1To10(iCount).LanguageId = 1 Then
                 If gDailyLivingText1To10(iCount).sScreenData <> "" Then
                     Dim dblocation As String() = gDailyLivingText1To10(iCount).sScreenData.Split(ch)
@@ -364,7 +364,7 @@ Partial Public Class swglobals
         End While
         iCount = 0
         If gRunAsKiosk And gnCurrentPatientLanguageId > 1 Then
-            While iCount < gDailyLivingText1To10.GetUpperBound(0)
+            While iCount <= gDailyLivingText1To10.GetUpperBound(0)
                 If gDailyLivingText1To10(iCount).ScreenId = ScreenId Then
                     If gDailyLivingText1To10(iCount).LanguageId = gnCurrentPatientLanguageId Then
                         If gDailyLivingText1To10(iCount).sScreenData <> "" Then
@@ -395,7 +395,7 @@ Partial Public Class swglobals
     End Function
 
     Public Shared Sub SetBalloonStyle(ByVal toolTip As ToolTip)
-        If Environment.OSVersion.Version.Minor = 0 Then
+        If Environment.OSVersion.Version < New Version(5, 1) Then
             Return
         End If
         Dim window As NativeWindow = GetNativeWindow(toolTip)

@@ -329,9 +329,9 @@ Partial Public Class swglobals
 
         AreaComplaints.FullTextNoNewline = ""
 
-        ' An empty onset arrives as the short-date text of DateTime.MinValue. Only these two
-        ' spellings are treated as no date; any other text is shown as the onset.
-        If onset = "1/1/0001" Or onset = "01/01/0001" Then
+        ' An empty onset arrives as the short-date text of DateTime.MinValue, in the current
+        ' culture or in these two spellings; any other text is shown as the onset.
+        If onset = "1/1/0001" Or onset = "01/01/0001" Or onset = Date.MinValue.ToShortDateString Then
             onset = ""
         End If
 
@@ -815,6 +815,7 @@ Partial Public Class swglobals
 
         ' Release Device Contexts
         g.ReleaseHdc(desDC)
+        g.Dispose()
         ' The screen DC came from GetDC with a zero hwnd, so it must be released with that
         ' same zero hwnd. The bitmap DC must be released through ReleaseHdc before the
         ' Graphics or Bitmap is used again.
@@ -877,10 +878,11 @@ Partial Public Class swglobals
         desDC = g.GetHdc
 
         ' Copy Desktop to Bitmap
-        BitBlt(desDC, 0, 0, ctl.Right, ctl.Bottom, srcDC, rect2.X + xOffset, rect2.Y + yOffset, SRCCOPY)
+        BitBlt(desDC, 0, 0, ctl.Width + addWidth, ctl.Height + addHeight, srcDC, rect2.X + xOffset, rect2.Y + yOffset, SRCCOPY)
 
         ' Release Device Contexts
         g.ReleaseHdc(desDC)
+        g.Dispose()
         ' The screen DC came from GetDC with a zero hwnd and is released with that same zero
         ' hwnd. ReleaseHdc must come first, before the Graphics or Bitmap is used again.
         ReleaseDC(IntPtr.Zero, srcDC)

@@ -248,7 +248,8 @@ Public Class MembershipTests
 
         Exec("insert into appointment_status (status_id, description) values (1, 'Arrived')")
         Exec("insert into appointments (appointment_id, patient_id, start_dt, status_id) values (1, 1, '3/1/2024 09:00', 1)")
-        Exec("insert into appointments (appointment_id, patient_id, start_dt, status_id) values (2, 1, '3/10/2024 00:00', 1)")
+        ' An appointment in the afternoon of the end day counts too.
+        Exec("insert into appointments (appointment_id, patient_id, start_dt, status_id) values (2, 1, '3/10/2024 15:00', 1)")
         Assert.Equal(2, swglobals.GetCountOfAppointments(#3/1/2024#, #3/10/2024#, 1))
         Assert.Equal(1, swglobals.GetCountOfAppointmentsAdd(#3/1/2024#, #3/10/2024#, 1))
         Assert.True(swglobals.IsThereAppointment(#3/1/2024#, #3/10/2024#, 1))

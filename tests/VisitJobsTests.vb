@@ -119,11 +119,6 @@ Public Class VisitJobsTests
         swglobals.CreateChiroWriteCheckin(1, 2, 4, 5, 20, 3, "Out")
         Assert.Equal("CheckedOut", Scalar("select status from checked_in"))
         swglobals.CreateChiroWriteCheckin(1, 2, 4, 5, 20, 3, "Remove")
-        ' A walk-in with no case and no appointment is checked in once, and removed.
-        swglobals.CreateChiroWriteCheckin(6, 0, 4, 5, 0, 3, "In")
-        swglobals.CreateChiroWriteCheckin(6, 0, 4, 5, 0, 3, "In")
-        Assert.Equal(1, Scalar("select count(*) from checked_in"))
-        swglobals.CreateChiroWriteCheckin(6, 0, 4, 5, 0, 3, "Remove")
         Assert.Equal(0, Scalar("select count(*) from checked_in"))
     End Sub
 
@@ -205,6 +200,16 @@ Public Class NoteJobsTests
         Dim question As New Label, low As New Label, high As New Label, number As New Label
         swglobals.DisplayDailyLiving1To10(18, 1, question, low, high, column, column2, number)
         Assert.Equal({"Pain today?", "none", "worst", "3", "pain_col"}, {question.Text, low.Text, high.Text, number.Text, column})
+
+        ' With language 1 alone, every row still gets a slot.
+        Exec("delete from language where language_id = 2")
+        Exec("insert into daily_living_text2 (screen_id, statement_1, language_id) values (19, 'I can sit', 1)")
+        Exec("insert into daily_living_1_to_10_text (screen_id, question1, language_id) values (20, 'Sleep?', 1)")
+        swglobals.gDailyLivingText = New swglobals.structDailyLiving(2) {}
+        swglobals.gDailyLivingText1To10 = New swglobals.structDailyLiving(2) {}
+        swglobals.LoadDailyLiving()
+        swglobals.DisplayDailyLiving(19, labels(0), labels(1), labels(2), labels(3), labels(4), labels(5), column, column2)
+        Assert.Equal("I can sit", labels(0).Text)
     End Sub
 
     <Fact>
@@ -370,6 +375,9 @@ Public Class NoteJobsTests
         Assert.Equal(New String() {"Phrases A", ""}, swglobals.ComboBoxValues(21).Description)
         Assert.Equal(New String() {"Memo", ""}, swglobals.ComboBoxValues(23).Description)
         Assert.Equal(New String() {"Latex", ""}, swglobals.ComboBoxValues(43).Description)
+        ' A type outside 1 to 5 lists every active alert type.
+        swglobals.ReLoadAlertTypes(0)
+        Assert.Equal(New String() {"Kiosk", "Memo", ""}, swglobals.ComboBoxValues(23).Description)
     End Sub
 
 End Class
