@@ -81,39 +81,42 @@ Partial Public Class swglobals
 
         Reader = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, Sql)
 
-        While Reader.Read
+        Try
+            While Reader.Read
 
-            ' tax_rate is held as a percentage, and the 0.01 factor turns 8.25 into 0.0825.
-            TaxRate = decNullToZero(Reader("tax_rate")) * 0.01
-            Units = intNullToEmpty(Reader("units"))
-            ' A null amt reads as 0.
-            Charge = decNullToZero(Reader("amt"))
-            Pmts = decNullToZero(Reader("ins_payments"))
-            Adjs = decNullToZero(Reader("adjust_writeoff"))
-            WOff = decNullToZero(Reader("writeoff"))
+                ' tax_rate is held as a percentage, and the 0.01 factor turns 8.25 into 0.0825.
+                TaxRate = decNullToZero(Reader("tax_rate")) * 0.01
+                Units = intNullToEmpty(Reader("units"))
+                ' A null amt reads as 0.
+                Charge = decNullToZero(Reader("amt"))
+                Pmts = decNullToZero(Reader("ins_payments"))
+                Adjs = decNullToZero(Reader("adjust_writeoff"))
+                WOff = decNullToZero(Reader("writeoff"))
 
 
-            If SNullToEmpty(Reader("taxable")) = "Y" Then
-                ' Worked example: tax_rate 8.25, 2 units at 50.00 gives Math.Round(100.00 *
-                ' 0.0825, 2) = 8.25, and the row adds 108.25. Math.Round rounds halves to even, so
-                ' 0.125 becomes 0.12.
-                Tax = Math.Round(Units * Charge * TaxRate, 2)
-            Else
-                Tax = 0.00
-            End If
-
-            ' Only original detail rows (flag Y or blank) that are not returned add to the
-            ' balance. Rows with any other original value add nothing.
-            If SNullToEmpty(Reader("original")) = "Y" Or SNullToEmpty(Reader("original")) = "" Then
-                If SNullToEmpty(Reader("returned")) <> "Y" Then
-                    Balance += Units * Charge + Tax
+                If SNullToEmpty(Reader("taxable")) = "Y" Then
+                    ' Worked example: tax_rate 8.25, 2 units at 50.00 gives Math.Round(100.00 *
+                    ' 0.0825, 2) = 8.25, and the row adds 108.25. Math.Round rounds halves to even, so
+                    ' 0.125 becomes 0.12.
+                    Tax = Math.Round(Units * Charge * TaxRate, 2)
+                Else
+                    Tax = 0.00
                 End If
-            End If
+
+                ' Only original detail rows (flag Y or blank) that are not returned add to the
+                ' balance. Rows with any other original value add nothing.
+                If SNullToEmpty(Reader("original")) = "Y" Or SNullToEmpty(Reader("original")) = "" Then
+                    If SNullToEmpty(Reader("returned")) <> "Y" Then
+                        Balance += Units * Charge + Tax
+                    End If
+                End If
 
 
-        End While
+            End While
 
-        Reader.Close()
+        Finally
+            Reader.Close()
+        End Try
 
         ' CurrBal is written only after every row is read. If the query or a read throws, the
         ' caller's value is left as it was.

@@ -255,7 +255,7 @@ Partial Public Class swglobals
 
         ' Example: with a start 20 days ago and a 14-day period, the loop stops 8 days ahead and
         ' steps back to 6 days ago.
-        If dCycleStart <> Nothing And nDaysInPeriod <> 0 Then
+        If dCycleStart <> Nothing And nDaysInPeriod <> 0 And dCycleStart <= Today Then
             Do While dPayPeriod <= Today
                 dPayPeriod = dPayPeriod.AddDays(nDaysInPeriod)
             Loop
@@ -263,7 +263,7 @@ Partial Public Class swglobals
             CalculateCurrentPayPeriod = dPayPeriod
 
         Else
-            ' With no start date or period length, today is returned.
+            ' With no start date or period length, or a start still to come, today is returned.
             CalculateCurrentPayPeriod = Today.Date
         End If
     End Function

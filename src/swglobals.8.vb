@@ -147,19 +147,22 @@ Partial Public Class swglobals
 
         ' need to do a union all to get second table screen id 17 and 18
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sqlstr)
-        While dr.Read()
-            gDailyLivingText(iCount).ScreenId = intNullToEmpty(dr.GetInt32(0))
-            gDailyLivingText(iCount).LanguageId = intNullToEmpty(dr.Item(8))
-            gDailyLivingText(iCount).sStatement1 = sNullToEmpty(dr.Item(1))
-            gDailyLivingText(iCount).sStatement2 = sNullToEmpty(dr.Item(2))
-            gDailyLivingText(iCount).sStatement3 = sNullToEmpty(dr.Item(3))
-            gDailyLivingText(iCount).sStatement4 = sNullToEmpty(dr.Item(4))
-            gDailyLivingText(iCount).sStatement5 = sNullToEmpty(dr.Item(5))
-            gDailyLivingText(iCount).sStatement6 = sNullToEmpty(dr.Item(6))
-            gDailyLivingText(iCount).sScreenData = sNullToEmpty(dr.Item(7))
-            iCount = iCount + 1
-        End While
-        dr.Close()
+        Try
+            While dr.Read()
+                gDailyLivingText(iCount).ScreenId = intNullToEmpty(dr.GetInt32(0))
+                gDailyLivingText(iCount).LanguageId = intNullToEmpty(dr.Item(8))
+                gDailyLivingText(iCount).sStatement1 = sNullToEmpty(dr.Item(1))
+                gDailyLivingText(iCount).sStatement2 = sNullToEmpty(dr.Item(2))
+                gDailyLivingText(iCount).sStatement3 = sNullToEmpty(dr.Item(3))
+                gDailyLivingText(iCount).sStatement4 = sNullToEmpty(dr.Item(4))
+                gDailyLivingText(iCount).sStatement5 = sNullToEmpty(dr.Item(5))
+                gDailyLivingText(iCount).sStatement6 = sNullToEmpty(dr.Item(6))
+                gDailyLivingText(iCount).sScreenData = sNullToEmpty(dr.Item(7))
+                iCount = iCount + 1
+            End While
+        Finally
+            dr.Close()
+        End Try
         ' Reloads the 1-to-10 wording as well, so both caches refresh together.
         Call LoadDailyLiving1To10()
     End Function
@@ -205,16 +208,19 @@ Partial Public Class swglobals
         ReDim gDailyLivingText1To10(i * (iLangCount + 1))
         sqlstr = "select screen_id, question1, low_text, high_text, screen_data, language_id from daily_living_1_to_10_text "
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sqlstr)
-        While dr.Read()
-            gDailyLivingText1To10(iCount).ScreenId = intNullToEmpty(dr.GetInt32(0))
-            gDailyLivingText1To10(iCount).LanguageId = intNullToEmpty(dr.Item(5))
-            gDailyLivingText1To10(iCount).sStatement1 = sNullToEmpty(dr.Item(1))
-            gDailyLivingText1To10(iCount).sStatement2 = sNullToEmpty(dr.Item(2))
-            gDailyLivingText1To10(iCount).sStatement3 = sNullToEmpty(dr.Item(3))
-            gDailyLivingText1To10(iCount).sScreenData = sNullToEmpty(dr.Item(4))
-            iCount = iCount + 1
-        End While
-        dr.Close()
+        Try
+            While dr.Read()
+                gDailyLivingText1To10(iCount).ScreenId = intNullToEmpty(dr.GetInt32(0))
+                gDailyLivingText1To10(iCount).LanguageId = intNullToEmpty(dr.Item(5))
+                gDailyLivingText1To10(iCount).sStatement1 = sNullToEmpty(dr.Item(1))
+                gDailyLivingText1To10(iCount).sStatement2 = sNullToEmpty(dr.Item(2))
+                gDailyLivingText1To10(iCount).sStatement3 = sNullToEmpty(dr.Item(3))
+                gDailyLivingText1To10(iCount).sScreenData = sNullToEmpty(dr.Item(4))
+                iCount = iCount + 1
+            End While
+        Finally
+            dr.Close()
+        End Try
     End Function
 
     Public Shared Function DisplayDailyLiving(ByVal ScreenId As Integer, ByVal ctl1 As Control, ByVal ctl2 As Control, ByVal ctl3 As Control, ByVal ctl4 As Control, ByVal ctl5 As Control, ByVal ctl6 As Control, ByRef dbColumn As String, ByRef dbColumn2 As String)

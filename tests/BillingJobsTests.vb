@@ -300,6 +300,9 @@ Public Class SettingsTests
         ' On a period's first day, that day is the start.
         Exec("update system_settings set pay_period_start_dt = '" & Today.AddDays(-28).ToString("yyyy-MM-dd") & "'")
         Assert.Equal(Today, swglobals.CalculateCurrentPayPeriod())
+        ' Before the first period starts, today is returned.
+        Exec("update system_settings set pay_period_start_dt = '" & Today.AddDays(5).ToString("yyyy-MM-dd") & "'")
+        Assert.Equal(Today, swglobals.CalculateCurrentPayPeriod())
     End Sub
 
     <Fact>

@@ -331,6 +331,12 @@ Public Class NoteJobsTests
         Assert.True(swglobals.ApplySqlFileToDb(script, True, False))
         Assert.Equal("uno", Scalar("select description from labels where label_id = 1"))
         Assert.True(File.Exists(script & ".sqo"))
+        ' A file that ends right after its last marker is applied whole.
+        File.WriteAllText(script, "update labels set description = 'one' where label_id = 1" & vbLf & "PPT_GO_NOW!_PPT_GO_NOW!")
+        Using closer As Timer = WindowJobsTests.CloseMessageBoxes()
+            Assert.True(swglobals.ApplySqlFileToDb(script, False, False))
+        End Using
+        Assert.Equal("one", Scalar("select description from labels where label_id = 1"))
     End Sub
 
     <Fact>
