@@ -210,122 +210,125 @@ Partial Public Class swglobals
         Dim tmpDate As Date
         Dim TotalCharged As Decimal = 0, TotalPaid As Decimal = 0
         Dim PassDueDate As String = ""
-        While dr.Read()
-            Dim vCalcLevel As Integer = smallintNullToEmpty(dr("calc_level"))
+        Try
+            While dr.Read()
+                Dim vCalcLevel As Integer = smallintNullToEmpty(dr("calc_level"))
 
-            ' Rows with calc_level 0, or every row when insurance billing is off, are totaled
-            ' from the raw charge and payment lines. Other rows use the stored pat_balance and
-            ' ins_balance.
-            If vCalcLevel = 0 Or Not gInsuranceBillingEnabled Then
-                TaxRate = decNullToZero(dr("tax_rate")) * 0.01
-                ' A detail row with neither code and a cpt_code_id other than -1 is a payment.
-                ' Every other row, including one with cpt_code_id -1, is a charge.
-                If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
-                    If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
-                        ' A null amt reads as 0.
-                        AmtPaid = AmtPaid + decNullToZero(dr("amt"))
-                        TotalPaid = TotalPaid + decNullToZero(dr("amt"))
+                ' Rows with calc_level 0, or every row when insurance billing is off, are totaled
+                ' from the raw charge and payment lines. Other rows use the stored pat_balance and
+                ' ins_balance.
+                If vCalcLevel = 0 Or Not gInsuranceBillingEnabled Then
+                    TaxRate = decNullToZero(dr("tax_rate")) * 0.01
+                    ' A detail row with neither code and a cpt_code_id other than -1 is a payment.
+                    ' Every other row, including one with cpt_code_id -1, is a charge.
+                    If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
+                        If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
+                            ' A null amt reads as 0.
+                            AmtPaid = AmtPaid + decNullToZero(dr("amt"))
+                            TotalPaid = TotalPaid + decNullToZero(dr("amt"))
+                        End If
+                    Else
+                        Units = intNullToEmpty(dr("units"))
+                        AmountPaid = decNullToZero(dr("amt"))
+                        InsPayNumber = decNullToZero(dr("ins_payments"))
+                        AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
+                        InsPayWo = decNullToZero(dr("writeoff"))
+                        If sNullToEmpty(dr("taxable")) = "Y" Then
+                            ' tax_rate is a percent, so 2 units at 10.00 with a rate of 8.25 gives
+                            ' 1.65. Math.Round defaults to banker's rounding, so 0.125 becomes
+                            ' 0.12.
+                            TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
+                        Else
+                            TaxCharged = 0
+                        End If
+
+                        'If transaction is original and not returned or voided, then add to balance
+                        If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
+                            If sNullToEmpty(dr("returned")) <> "Y" Then
+                                ' The net owed per charge line is units times amount plus tax,
+                                ' less insurance payments, adjustments and writeoff: 2 x 50.00 + 0
+                                ' - 60.00 - 10.00 - 0 = 30.00.
+                                AmtOwed = AmtOwed + (Units * AmountPaid) + TaxCharged
+                                AmtOwed = AmtOwed - InsPayNumber - AdjwoNumber - InsPayWo
+                                TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                                TotalCharged = TotalCharged - InsPayNumber - AdjwoNumber - InsPayWo
+                            End If
+                        End If
                     End If
                 Else
-                    Units = intNullToEmpty(dr("units"))
-                    AmountPaid = decNullToZero(dr("amt"))
-                    InsPayNumber = decNullToZero(dr("ins_payments"))
-                    AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
-                    InsPayWo = decNullToZero(dr("writeoff"))
-                    If sNullToEmpty(dr("taxable")) = "Y" Then
-                        ' tax_rate is a percent, so 2 units at 10.00 with a rate of 8.25 gives
-                        ' 1.65. Math.Round defaults to banker's rounding, so 0.125 becomes
-                        ' 0.12.
-                        TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
-                    Else
-                        TaxCharged = 0
-                    End If
-
-                    'If transaction is original and not returned or voided, then add to balance
+                    'If is original and not returned or voided then add to balance
                     If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
                         If sNullToEmpty(dr("returned")) <> "Y" Then
-                            ' The net owed per charge line is units times amount plus tax,
-                            ' less insurance payments, adjustments and writeoff: 2 x 50.00 + 0
-                            ' - 60.00 - 10.00 - 0 = 30.00.
-                            AmtOwed = AmtOwed + (Units * AmountPaid) + TaxCharged
-                            AmtOwed = AmtOwed - InsPayNumber - AdjwoNumber - InsPayWo
-                            TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
-                            TotalCharged = TotalCharged - InsPayNumber - AdjwoNumber - InsPayWo
+                            PatAmtOwed = PatAmtOwed + decNullToZero(dr("pat_balance"))
+                            PatAmtOwed = PatAmtOwed - decNullToZero(dr("unused_payment_amt"))
+                            InsAmtOwed = InsAmtOwed + decNullToZero(dr("ins_balance"))
+                            AmtOwed = AmtOwed + decNullToZero(dr("pat_balance"))
+                            AmtOwed = AmtOwed + decNullToZero(dr("ins_balance"))
+                            ' Unused payment money lowers the patient share and, counted as paid,
+                            ' raises CurrBal by the same amount.
+                            AmtPaid = AmtPaid + decNullToZero(dr("unused_payment_amt"))
+
+                            ' A charge row whose balance, payment, due, unused and writeoff fields
+                            ' are all zero is treated as not yet split between patient and
+                            ' insurance. Its full amt goes to both the patient share and the total
+                            ' owed.
+                            If decNullToZero(dr("pat_balance")) = 0 And decNullToZero(dr("ins_balance")) = 0 And
+                                    decNullToZero(dr("pat_payments")) = 0 And decNullToZero(dr("ins_payments")) = 0 And
+                                    decNullToZero(dr("adjust_writeoff")) = 0 And decNullToZero(dr("pat_due_amt")) = 0 And
+                                    decNullToZero(dr("ins_due_amt")) = 0 And decNullToZero(dr("unused_payment_amt")) = 0 And
+                                    decNullToZero(dr("writeoff")) = 0 And Not sNullToEmpty(dr("payment_description")) = "Prepaid Credit" And
+                                    intNullToEmpty(dr("cpt_code_id")) > 0 Then
+                                PatAmtOwed = PatAmtOwed + decNullToZero(dr("amt"))
+                                AmtOwed = AmtOwed + decNullToZero(dr("amt"))
+                            End If
+                        End If
+                    End If
+
+                    'calculate total of patient payments and tax including previous amount paid
+                    TaxRate = decNullToZero(dr("tax_rate")) * 0.01
+                    ' These totals repeat the per-line arithmetic only to feed the zero check
+                    ' after the loop. In this branch AmtPaid changes only through
+                    ' unused_payment_amt.
+                    If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
+                        If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
+                            TotalPaid = TotalPaid + decNullToZero(dr("amt"))
+                        End If
+                    Else
+                        Units = intNullToEmpty(dr("units"))
+                        AmountPaid = decNullToZero(dr("amt"))
+                        InsPayNumber = decNullToZero(dr("ins_payments"))
+                        AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
+                        InsPayWo = decNullToZero(dr("writeoff"))
+                        If sNullToEmpty(dr("taxable")) = "Y" Then
+                            TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
+                        Else
+                            TaxCharged = 0
+                        End If
+                        If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
+                            If sNullToEmpty(dr("returned")) <> "Y" Then
+                                TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                                TotalCharged = TotalCharged - InsPayNumber - AdjwoNumber - InsPayWo
+                            End If
                         End If
                     End If
                 End If
-            Else
-                'If is original and not returned or voided then add to balance
-                If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
-                    If sNullToEmpty(dr("returned")) <> "Y" Then
-                        PatAmtOwed = PatAmtOwed + decNullToZero(dr("pat_balance"))
-                        PatAmtOwed = PatAmtOwed - decNullToZero(dr("unused_payment_amt"))
-                        InsAmtOwed = InsAmtOwed + decNullToZero(dr("ins_balance"))
-                        AmtOwed = AmtOwed + decNullToZero(dr("pat_balance"))
-                        AmtOwed = AmtOwed + decNullToZero(dr("ins_balance"))
-                        ' Unused payment money lowers the patient share and, counted as paid,
-                        ' raises CurrBal by the same amount.
-                        AmtPaid = AmtPaid + decNullToZero(dr("unused_payment_amt"))
 
-                        ' A charge row whose balance, payment, due, unused and writeoff fields
-                        ' are all zero is treated as not yet split between patient and
-                        ' insurance. Its full amt goes to both the patient share and the total
-                        ' owed.
-                        If decNullToZero(dr("pat_balance")) = 0 And decNullToZero(dr("ins_balance")) = 0 And
-                                decNullToZero(dr("pat_payments")) = 0 And decNullToZero(dr("ins_payments")) = 0 And
-                                decNullToZero(dr("adjust_writeoff")) = 0 And decNullToZero(dr("pat_due_amt")) = 0 And
-                                decNullToZero(dr("ins_due_amt")) = 0 And decNullToZero(dr("unused_payment_amt")) = 0 And
-                                decNullToZero(dr("writeoff")) = 0 And Not sNullToEmpty(dr("payment_description")) = "Prepaid Credit" And
-                                intNullToEmpty(dr("cpt_code_id")) > 0 Then
-                            PatAmtOwed = PatAmtOwed + decNullToZero(dr("amt"))
-                            AmtOwed = AmtOwed + decNullToZero(dr("amt"))
-                        End If
-                    End If
-                End If
-
-                'calculate total of patient payments and tax including previous amount paid
-                TaxRate = decNullToZero(dr("tax_rate")) * 0.01
-                ' These totals repeat the per-line arithmetic only to feed the zero check
-                ' after the loop. In this branch AmtPaid changes only through
-                ' unused_payment_amt.
-                If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
-                    If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
-                        TotalPaid = TotalPaid + decNullToZero(dr("amt"))
+                ' The running balance is checked after every row, so PassDueDate holds the
+                ' payment_dt of the first row after the balance last stood at exactly zero. A
+                ' credit also counts as nonzero. This relies on the rows being ordered by
+                ' payment_dt.
+                If AmtPaid - AmtOwed <> 0 Then
+                    If PassDueDate = "" Then
+                        tmpDate = dtNullToEmpty(dr("payment_dt"))
+                        PassDueDate = tmpDate.ToShortDateString
                     End If
                 Else
-                    Units = intNullToEmpty(dr("units"))
-                    AmountPaid = decNullToZero(dr("amt"))
-                    InsPayNumber = decNullToZero(dr("ins_payments"))
-                    AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
-                    InsPayWo = decNullToZero(dr("writeoff"))
-                    If sNullToEmpty(dr("taxable")) = "Y" Then
-                        TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
-                    Else
-                        TaxCharged = 0
-                    End If
-                    If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
-                        If sNullToEmpty(dr("returned")) <> "Y" Then
-                            TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
-                            TotalCharged = TotalCharged - InsPayNumber - AdjwoNumber - InsPayWo
-                        End If
-                    End If
+                    PassDueDate = ""
                 End If
-            End If
-
-            ' The running balance is checked after every row, so PassDueDate holds the
-            ' payment_dt of the first row after the balance last stood at exactly zero. A
-            ' credit also counts as nonzero. This relies on the rows being ordered by
-            ' payment_dt.
-            If AmtPaid - AmtOwed <> 0 Then
-                If PassDueDate = "" Then
-                    tmpDate = dtNullToEmpty(dr("payment_dt"))
-                    PassDueDate = tmpDate.ToShortDateString
-                End If
-            Else
-                PassDueDate = ""
-            End If
-        End While
-        dr.Close()
+            End While
+        Finally
+            dr.Close()
+        End Try
 
         ' A positive result is a credit and a negative result is owed: a 100.00 charge with a
         ' 60.00 payment gives -40.00. CalculatePatientBalance uses the opposite sign.
@@ -366,44 +369,47 @@ Partial Public Class swglobals
         Dim AmountPaid As Decimal, TaxRate As Decimal, TaxCharged As Decimal, Units As Integer
         Dim AmtOwed As Decimal = 0, TotalCharged As Decimal = 0, TotalPaid As Decimal = 0
 
-        While dr.Read()
-            Dim vCalcLevel As Integer = smallintNullToEmpty(dr("calc_level"))
+        Try
+            While dr.Read()
+                Dim vCalcLevel As Integer = smallintNullToEmpty(dr("calc_level"))
 
-            If vCalcLevel = 0 Then
-                TaxRate = decNullToZero(dr("tax_rate")) * 0.01
-                If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
-                    If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
-                        TotalPaid = TotalPaid + decNullToZero(dr("amt"))
+                If vCalcLevel = 0 Then
+                    TaxRate = decNullToZero(dr("tax_rate")) * 0.01
+                    If sNullToEmpty(dr("cpt_code")) = "" And sNullToEmpty(dr("alternate_code")) = "" And intNullToEmpty(dr("cpt_code_id")) <> -1 Then
+                        If sNullToEmpty(dr("reversed")) = "" And sNullToEmpty(dr("payment_description")) <> "Prepaid Credit" Then
+                            TotalPaid = TotalPaid + decNullToZero(dr("amt"))
+                        End If
+                    Else
+                        Units = intNullToEmpty(dr("units"))
+                        AmountPaid = decNullToZero(dr("amt"))
+                        If sNullToEmpty(dr("taxable")) = "Y" Then
+                            TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
+                        Else
+                            TaxCharged = 0
+                        End If
+
+                        'If transaction is original and not returned or voided, then add to balance
+                        If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
+                            If sNullToEmpty(dr("returned")) <> "Y" Then
+                                ' Unlike CalculateCurrentBalance, insurance payments, adjustments
+                                ' and writeoffs are not subtracted here.
+                                TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                            End If
+                        End If
                     End If
                 Else
-                    Units = intNullToEmpty(dr("units"))
-                    AmountPaid = decNullToZero(dr("amt"))
-                    If sNullToEmpty(dr("taxable")) = "Y" Then
-                        TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
-                    Else
-                        TaxCharged = 0
-                    End If
-
-                    'If transaction is original and not returned or voided, then add to balance
+                    'If is original and not returned or voided then add to balance
                     If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
                         If sNullToEmpty(dr("returned")) <> "Y" Then
-                            ' Unlike CalculateCurrentBalance, insurance payments, adjustments
-                            ' and writeoffs are not subtracted here.
-                            TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                            AmtOwed = AmtOwed + decNullToZero(dr("pat_balance"))
+                            AmtOwed = AmtOwed - decNullToZero(dr("unused_payment_amt"))
                         End If
                     End If
                 End If
-            Else
-                'If is original and not returned or voided then add to balance
-                If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
-                    If sNullToEmpty(dr("returned")) <> "Y" Then
-                        AmtOwed = AmtOwed + decNullToZero(dr("pat_balance"))
-                        AmtOwed = AmtOwed - decNullToZero(dr("unused_payment_amt"))
-                    End If
-                End If
-            End If
-        End While
-        dr.Close()
+            End While
+        Finally
+            dr.Close()
+        End Try
 
         ' Stored patient balances win when nonzero, reduced by any overpayment on the raw
         ' lines: 40.00 owed with 120.00 paid against 100.00 charged gives 20.00.

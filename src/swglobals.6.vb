@@ -127,78 +127,81 @@ Partial Public Class swglobals
             sCodeColumn = "provider_id"
         End If
 
-        Do While oDataReader.Read
+        Try
+            Do While oDataReader.Read
 
-            ReDim Preserve ComboBoxValues(nKey).sCodeValue(i)
-            ReDim Preserve ComboBoxValues(nKey).nCodeValue(i)
-            ReDim Preserve ComboBoxValues(nKey).Description(i)
-            ' For Text fields it would be best to use Trim
-            If DataType = DataType.DT_String Then
-                ' Trim on a DBNull code throws, so the code column must not be null for string
-                ' lists.
-                ComboBoxValues(nKey).sCodeValue(i) = Trim(oDataReader(sCodeColumn))
-            Else
-                ComboBoxValues(nKey).nCodeValue(i) = CLng(oDataReader(sCodeColumn))
-            End If
-            If nKey = 41 Then           'include the description if it's a combobox for exams (because they used bind field)
-                sDescription = "ID: " & intNullToEmpty(oDataReader("patient_order_id")).ToString & " " & _
-                                dtNullToEmpty(oDataReader("create_dt")).ToShortDateString & " " & _
-                                sNullToEmpty(oDataReader("order_type"))
-                ComboBoxValues(nKey).Description(i) = sDescription
-            ElseIf nKey = 8 Then                    'Includes the company name
-                ' Descriptions are read from the AlternateName column, not sDescriptionColumn,
-                ' so that name must appear in the select list. Here a row reads "Name -
-                ' Company", or just "Name" when the company is empty.
-                ComboBoxValues(nKey).Description(i) = Trim(sNullToEmpty(oDataReader(AlternateName)))
-                If sNullToEmpty(oDataReader("company_name")) <> "" Then
-                    ComboBoxValues(nKey).Description(i) = ComboBoxValues(nKey).Description(i) & " - " & sNullToEmpty(oDataReader("company_name"))
+                ReDim Preserve ComboBoxValues(nKey).sCodeValue(i)
+                ReDim Preserve ComboBoxValues(nKey).nCodeValue(i)
+                ReDim Preserve ComboBoxValues(nKey).Description(i)
+                ' For Text fields it would be best to use Trim
+                If DataType = DataType.DT_String Then
+                    ' Trim on a DBNull code throws, so the code column must not be null for string
+                    ' lists.
+                    ComboBoxValues(nKey).sCodeValue(i) = Trim(oDataReader(sCodeColumn))
+                Else
+                    ComboBoxValues(nKey).nCodeValue(i) = CLng(oDataReader(sCodeColumn))
                 End If
+                If nKey = 41 Then           'include the description if it's a combobox for exams (because they used bind field)
+                    sDescription = "ID: " & intNullToEmpty(oDataReader("patient_order_id")).ToString & " " & _
+                                    dtNullToEmpty(oDataReader("create_dt")).ToShortDateString & " " & _
+                                    sNullToEmpty(oDataReader("order_type"))
+                    ComboBoxValues(nKey).Description(i) = sDescription
+                ElseIf nKey = 8 Then                    'Includes the company name
+                    ' Descriptions are read from the AlternateName column, not sDescriptionColumn,
+                    ' so that name must appear in the select list. Here a row reads "Name -
+                    ' Company", or just "Name" when the company is empty.
+                    ComboBoxValues(nKey).Description(i) = Trim(sNullToEmpty(oDataReader(AlternateName)))
+                    If sNullToEmpty(oDataReader("company_name")) <> "" Then
+                        ComboBoxValues(nKey).Description(i) = ComboBoxValues(nKey).Description(i) & " - " & sNullToEmpty(oDataReader("company_name"))
+                    End If
 
-            Else
-                ComboBoxValues(nKey).Description(i) = Trim(sNullToEmpty(oDataReader(AlternateName)))
-            End If
-            If sTable = "case_type" Then            'Case type is used in the image viewer also
-                ' Every path in this block adds exactly one entry for the row, with Nothing
-                ' when there is no usable picture. gCaseImages must already exist, and it is
-                ' appended to, never cleared, here.
-                If sNullToEmpty(oDataReader("picture_path")) <> Nothing And sNullToEmpty(oDataReader("picture_path")) <> "" Then
-                    If System.IO.File.Exists(sNullToEmpty(oDataReader("picture_path"))) Then
+                Else
+                    ComboBoxValues(nKey).Description(i) = Trim(sNullToEmpty(oDataReader(AlternateName)))
+                End If
+                If sTable = "case_type" Then            'Case type is used in the image viewer also
+                    ' Every path in this block adds exactly one entry for the row, with Nothing
+                    ' when there is no usable picture. gCaseImages must already exist, and it is
+                    ' appended to, never cleared, here.
+                    If sNullToEmpty(oDataReader("picture_path")) <> Nothing And sNullToEmpty(oDataReader("picture_path")) <> "" Then
+                        If System.IO.File.Exists(sNullToEmpty(oDataReader("picture_path"))) Then
 
-                        Dim img As Image = Nothing
-                        Dim fs As FileStream = Nothing
-                        Try
-                            ' The picture is read through a FileStream and a clone is kept, so
-                            ' the file is not held open after loading.
-                            fs = New FileStream(sNullToEmpty(oDataReader("picture_path")), FileMode.Open, FileAccess.Read)
-                            img = Image.FromStream(fs)
-                            fs.Close()
-                            gCaseImages.Add(img.Clone)
-                            If Not img Is Nothing Then
-                                img.Dispose()
-                                img = Nothing                   'dispose of the memory
-                            End If
-                            If Not fs Is Nothing Then
-                                fs.Dispose()                            'close the connection to the file also
-                                fs = Nothing
-                            End If
-                        Catch ex As Exception
-                            ' Any load failure is silent and leaves a Nothing entry.
-                            If Not fs Is Nothing Then fs.Dispose()
+                            Dim img As Image = Nothing
+                            Dim fs As FileStream = Nothing
+                            Try
+                                ' The picture is read through a FileStream and a clone is kept, so
+                                ' the file is not held open after loading.
+                                fs = New FileStream(sNullToEmpty(oDataReader("picture_path")), FileMode.Open, FileAccess.Read)
+                                img = Image.FromStream(fs)
+                                fs.Close()
+                                gCaseImages.Add(img.Clone)
+                                If Not img Is Nothing Then
+                                    img.Dispose()
+                                    img = Nothing                   'dispose of the memory
+                                End If
+                                If Not fs Is Nothing Then
+                                    fs.Dispose()                            'close the connection to the file also
+                                    fs = Nothing
+                                End If
+                            Catch ex As Exception
+                                ' Any load failure is silent and leaves a Nothing entry.
+                                If Not fs Is Nothing Then fs.Dispose()
+                                gCaseImages.Add(Nothing)
+                            End Try
+
+                        Else
                             gCaseImages.Add(Nothing)
-                        End Try
-
+                            ' This box appears once for each row whose picture file is missing.
+                            MessageBox.Show("The file you have indicated to use for case type: " & Trim(oDataReader(AlternateName)) & " does not exist.  Please check your settings within Administration.")
+                        End If
                     Else
                         gCaseImages.Add(Nothing)
-                        ' This box appears once for each row whose picture file is missing.
-                        MessageBox.Show("The file you have indicated to use for case type: " & Trim(oDataReader(AlternateName)) & " does not exist.  Please check your settings within Administration.")
                     End If
-                Else
-                    gCaseImages.Add(Nothing)
                 End If
-            End If
-            i = i + 1
-        Loop
-        oDataReader.Close()
+                i = i + 1
+            Loop
+        Finally
+            oDataReader.Close()
+        End Try
 
         ReDim Preserve ComboBoxValues(nKey).sCodeValue(i)
         ReDim Preserve ComboBoxValues(nKey).nCodeValue(i)
