@@ -437,8 +437,7 @@ Partial Public Class swglobals
 
 	Public Shared Sub SetSecurity(ByVal SecurityId As Integer)
 		' This branch sets every flag to full access, but it does not touch the clinical-decision
-		' flags or gSecurityAllowEditTransactionsAlways, nor the gSecurity flags that the other
-		' branch cleared earlier.
+		' flags or gSecurityAllowEditTransactionsAlways.
 		If SecurityId = 0 Then
 			gWorkflowView = True
 			gWorkflowEdit = True

@@ -224,7 +224,7 @@ Partial Public Class swglobals
     ''' <summary>
     ''' Returns patient-payment distributions recorded against one detail line to their source
     ''' credits after its patient responsibility changes. The "Decrease" path trims or deletes
-    ''' distributions; any other AdjustType subtracts from the source credits.
+    ''' distributions; any other AdjustType takes AdjustAmt once from a source credit for the line.
     ''' </summary>
     Public Shared Sub AdjustPatientPaymentToPatientResponsibility(ByVal PaymentId As Integer, _
                                                              ByVal DetailId As Integer, _
