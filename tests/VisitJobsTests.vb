@@ -17,7 +17,7 @@ Public Class VisitJobsTests
 
     <Fact>
     Public Sub J7_CopyPriorVisitCopiesRowsAndComplaints()
-        Clear("visits", "soap", "phys_exam_diagnosis", "patient_complaints", "patient_complaints_detail")
+        Clear("visits", "soap", "phys_exam_diagnosis", "patient_complaints", "patient_complaints_detail", "visits_large_text")
         swglobals.gComplaintCopyLevel = "All"
         swglobals.gCopyReviewOfSystems = False
         swglobals.gCopyExamsOfSystems = False
@@ -42,6 +42,12 @@ Public Class VisitJobsTests
             Assert.False(swglobals.CopyPriorVisit(3, 0))
         End Using
         swglobals.gSQL_soap = swglobals.BuildVisitCopySql("soap")
+        ' An overlay on visit 4 copies the large text once.
+        Exec("insert into visits_large_text (visit_id, notes) values (3, 'MRI: normal')")
+        swglobals.gCopyMriResults = True
+        Assert.True(swglobals.CopyPriorVisit(3, 4))
+        swglobals.gCopyMriResults = False
+        Assert.Equal(1, Scalar("select count(*) from visits_large_text where visit_id = 4"))
     End Sub
 
     <Fact>
