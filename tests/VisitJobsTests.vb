@@ -233,6 +233,15 @@ Public Class NoteJobsTests
         Assert.Contains("Penicillin", swglobals.GetAllergies(1, 3, "Exam"))
         swglobals.gPrintMedications = "Soap Notes"
         Assert.Equal("", swglobals.GetMedications(1, 3, "Exam"))
+        ' With the connection down, the note gets neither list, and no error.
+        Dim connection As SqlClient.SqlConnection = swglobals.gDBConnection1
+        swglobals.gDBConnection1 = New SqlClient.SqlConnection()
+        Try
+            Assert.Equal("", swglobals.GetMedications(1, 3, "SOAP"))
+            Assert.Equal("", swglobals.GetAllergies(1, 3, "Exam"))
+        Finally
+            swglobals.gDBConnection1 = connection
+        End Try
     End Sub
 
     <Fact>
