@@ -17,7 +17,7 @@ Public Class BalanceTests
     End Sub
 
     <Fact>
-    Public Sub J15_CurrentBalanceOfChargesAndPayments()
+    Public Sub CurrentBalanceOfChargesAndPayments()
         EnterChargesAndPayment()
         swglobals.gInsuranceBillingEnabled = False
         Dim balance As Decimal, due As String = "", insurance As Decimal, patient As Decimal
@@ -40,7 +40,7 @@ Public Class BalanceTests
     End Sub
 
     <Fact>
-    Public Sub J15_SettledAccountReadsZeroAndReversedChargesDropOut()
+    Public Sub SettledAccountReadsZeroAndReversedChargesDropOut()
         EnterChargesAndPayment()
         Exec("update patient_payment_detail set amt = 110 where payment_id = 2")
         Exec("update patient_payment set reversed = 'Y' where payment_id = 3")
@@ -53,7 +53,7 @@ Public Class BalanceTests
     End Sub
 
     <Fact>
-    Public Sub J15_InsuranceBillingSplitsPatientAndInsuranceShares()
+    Public Sub InsuranceBillingSplitsPatientAndInsuranceShares()
         Clear("patient_payment", "patient_payment_detail", "cpt_codes")
         Exec("insert into cpt_codes (cpt_code_id, cpt_code, taxable) values (10, '97110', 'N')")
         Exec("insert into patient_payment (payment_id, patient_id, case_id, payment_dt, tax_rate, calc_level) values (1, 1, 2, '3/1/2024', 0, 1)")
@@ -71,7 +71,7 @@ Public Class BalanceTests
     End Sub
 
     <Fact>
-    Public Sub J15_InsuranceAdjustmentsDeductiblesAndCodes()
+    Public Sub InsuranceAdjustmentsDeductiblesAndCodes()
         Clear("patient_claims", "insurance_payment_distribution", "patient_claims_payments", "patient_payment", "patient_deductibles", "patient_external_deductibles")
         Exec("insert into patient_claims (claim_id, patient_id) values (1, 1)")
         ' The claim holds two payments; each distribution counts once, with its own payment.
@@ -125,7 +125,7 @@ Public Class PaymentTests
     End Function
 
     <Fact>
-    Public Sub J16_PaymentPaysOldestResponsibilityFirst()
+    Public Sub PaymentPaysOldestResponsibilityFirst()
         EnterResponsibility()
         swglobals.ApplyPatientPaymentToPatientResponsibility(1, 2, 5, 1, #3/10/2024#, 40D, False)
         Assert.Equal({0D, 30D, 10D, 10D, 0D}, {Detail("pat_balance", 1), Detail("pat_payments", 1), Detail("pat_balance", 3), Detail("pat_payments", 3), Detail("unused_payment_amt", 5)})
@@ -138,7 +138,7 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
-    Public Sub J16_LeftOverPaymentStaysUnusedAndPostsLater()
+    Public Sub LeftOverPaymentStaysUnusedAndPostsLater()
         EnterResponsibility()
         swglobals.ApplyPatientPaymentToPatientResponsibility(1, 2, 5, 1, #3/10/2024#, 70D, False)
         Assert.Equal(20D, Detail("unused_payment_amt", 5))
@@ -149,7 +149,7 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
-    Public Sub J16_PrepaidMembershipCreditPostsToResponsibility()
+    Public Sub PrepaidMembershipCreditPostsToResponsibility()
         EnterResponsibility()
         Exec("insert into patient_payment (payment_id, patient_id, case_id, payment_dt, calc_level, membership_payment) values (8, 1, 0, '2/1/2024', 1, 'Y')")
         Exec("insert into patient_payment_detail (payment_id, detail_id, cpt_code_id, amt, units, unused_payment_amt) values (8, 1, 0, 25, 1, 25)")
@@ -158,7 +158,7 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
-    Public Sub J16_PostingOrderCurrentKeepsThePaymentToItsOwnCharge()
+    Public Sub PostingOrderCurrentKeepsThePaymentToItsOwnCharge()
         EnterResponsibility()
         swglobals.gPatientPaymentPostingOrder = "Current"
         Try
@@ -170,7 +170,7 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
-    Public Sub J16_DecreasedResponsibilityReturnsThePayment()
+    Public Sub DecreasedResponsibilityReturnsThePayment()
         EnterResponsibility()
         swglobals.ApplyPatientPaymentToPatientResponsibility(1, 2, 5, 1, #3/10/2024#, 40D, False)
         swglobals.AdjustPatientPaymentToPatientResponsibility(3, 1, "Decrease", #3/11/2024#, 10D)
@@ -179,7 +179,7 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
-    Public Sub J16_TwoCreditsOnOneLine()
+    Public Sub TwoCreditsOnOneLine()
         EnterResponsibility()
         Exec("update patient_payment_detail set pat_balance = 0 where payment_id = 1")
         Exec("update patient_payment_detail set unused_payment_amt = 5 where payment_id = 5")
@@ -195,7 +195,7 @@ Public Class PaymentTests
     End Sub
 
     <Fact>
-    Public Sub J16_NegativeResponsibilityOffsetsTheClaimsOtherLines()
+    Public Sub NegativeResponsibilityOffsetsTheClaimsOtherLines()
         EnterResponsibility()
         Exec("update patient_payment_detail set pat_balance = -8 where payment_id = 3")
         Exec("insert into patient_payment_detail (payment_id, detail_id, cpt_code_id, amt, units, pat_balance, pat_payments) values (3, 2, 10, 12, 1, 12, 0)")
@@ -210,7 +210,7 @@ End Class
 Public Class MembershipTests
 
     <Fact>
-    Public Sub J17_NextBillIsGeneratedOnce()
+    Public Sub NextBillIsGeneratedOnce()
         Clear("patient_membership", "membership", "patient_membership_bill")
         Exec("insert into membership (membership_id, price, billed_every_no, billed_every_period, month_recurrency) values (1, 50, 1, 'month(s)', 'end_of_month')")
         Exec("insert into patient_membership (patient_membership_id, patient_id, membership_id, status, start_dt) values (4, 1, 1, 'Active', '1/1/2024')")
@@ -224,7 +224,7 @@ Public Class MembershipTests
     End Sub
 
     <Fact>
-    Public Sub J17_NextPaymentDateRules()
+    Public Sub NextPaymentDateRules()
         Assert.Equal(#3/15/2024#, swglobals.CalculateNextPaymentDate(#3/1/2024#, "week(s)", 2, ""))
         Assert.Equal(#4/30/2024#, swglobals.CalculateNextPaymentDate(#1/15/2024#, "month(s)", 3, "end_of_month"))
         Assert.Equal(#2/1/2024#, swglobals.CalculateNextPaymentDate(#1/15/2024#, "month(s)", 1, "beginning_of_month"))
@@ -236,7 +236,7 @@ Public Class MembershipTests
     End Sub
 
     <Fact>
-    Public Sub J17_AmountDueAndAppointmentsInAPeriod()
+    Public Sub AmountDueAndAppointmentsInAPeriod()
         Clear("patient_membership", "patient_membership_bill", "appointments", "appointment_status")
         Exec("insert into patient_membership (patient_membership_id, patient_id, membership_id, status) values (4, 1, 1, 'Active')")
         Exec("insert into patient_membership_bill (patient_membership_bill_id, patient_membership_id, amt_due, amt_paid, date_due, status) values (1, 4, 50, 20, '1/1/2024', 'Partial')")
@@ -261,7 +261,7 @@ End Class
 Public Class SettingsTests
 
     <Fact>
-    Public Sub J18_CardAccountCredentials()
+    Public Sub CardAccountCredentials()
         Clear("xcharge_account")
         Assert.Equal("", swglobals.XC_GetUserID())
         Exec("insert into xcharge_account (xcharge_account_id, xc_user, xc_password) values (1, 'clinic', 'pw')")
@@ -270,7 +270,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J19_PermissionsFromTheSecurityProfile()
+    Public Sub PermissionsFromTheSecurityProfile()
         Clear("security")
         Exec("insert into security (security_id, name, allow_admin, allow_new_visit, dont_allow_billing_codes_access) values (3, 'Front desk', 'N', 'Y', 'Y')")
         swglobals.SetSecurity(0)
@@ -292,7 +292,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J21_CurrentPayPeriodStart()
+    Public Sub CurrentPayPeriodStart()
         Clear("system_settings")
         Assert.Equal(Today, swglobals.CalculateCurrentPayPeriod())
         Exec("insert into system_settings (pay_period_start_dt, days_in_period) values ('" & Today.AddDays(-30).ToString("yyyy-MM-dd") & "', 14)")
@@ -306,7 +306,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J24_LicenceKeyStoredAndOverrideCodeRefused()
+    Public Sub LicenceKeyStoredAndOverrideCodeRefused()
         Clear("license_info")
         Exec("insert into license_info (license_key) values ('old')")
         Assert.True(swglobals.UpdateLicense("it's-new"))

@@ -3,7 +3,7 @@
 Public Class KeyTests
 
     <Fact>
-    Public Sub J2_NewKeysOnEmptyAndFilledTables()
+    Public Sub NewKeysOnEmptyAndFilledTables()
         Clear("patient")
         Assert.Equal(1, swglobals.GetKey("patient", "patient_id"))
         Assert.Equal(-1, swglobals.GetMinKey("patient", "patient_id"))
@@ -18,7 +18,7 @@ End Class
 Public Class ComboBoxTests
 
     <Fact>
-    Public Sub J3_ListsComeFromTheirTablesAndEndBlank()
+    Public Sub ListsComeFromTheirTablesAndEndBlank()
         Clear("providers", "insurance", "wf_categories")
         Exec("insert into wf_categories (wf_category_id, name) values (1, 'Oswestry Index')")
         Exec("insert into wf_categories (wf_category_id, name) values (2, 'Roland Morris')")
@@ -40,7 +40,7 @@ End Class
 Public Class ClinicalTests
 
     <Fact>
-    Public Sub J13_NoKnownMedicationsPlaceholder()
+    Public Sub NoKnownMedicationsPlaceholder()
         Clear("patient_medications")
         Const placeholder As String = "select status from patient_medications where patient_id = 5 and medication = 'No Known Medications'"
         swglobals.FixNoKnowMedications(5)
@@ -53,7 +53,7 @@ Public Class ClinicalTests
     End Sub
 
     <Fact>
-    Public Sub J12_AgeRuleMatchesOnlyPatientsInRange()
+    Public Sub AgeRuleMatchesOnlyPatientsInRange()
         Clear("clinical_decisions", "clinical_decisions_status", "clinical_decisions_conditions", "clinical_decisions_medications", "clinical_decisions_laboratory", "clinical_decisions_assign", "patient")
         Exec("insert into clinical_decisions (decision_id, name, status, rule_type, age_condition, age_begin, age_end) values (3, 'Seniors', 'Active', 'Decision', 'Between', 65, 120)")
         Exec("insert into patient (patient_id, last_name, first_name, date_of_birth) values (1, 'Old', 'Al', '1/2/1940')")
@@ -66,7 +66,7 @@ Public Class ClinicalTests
     End Sub
 
     <Fact>
-    Public Sub J12_DiagnosisAndDatedLabRules()
+    Public Sub DiagnosisAndDatedLabRules()
         Clear("clinical_decisions", "clinical_decisions_status", "clinical_decisions_conditions", "clinical_decisions_medications", "clinical_decisions_laboratory", "clinical_decisions_assign", "patient", "visits", "phys_exam_diagnosis", "diagnostic_codes", "patient_lab_results")
         Exec("insert into clinical_decisions (decision_id, status, rule_type) values (4, 'Active', 'Decision')")
         Exec("insert into clinical_decisions_conditions (decision_id, diagnosis_code_id) values (4, 12)")
@@ -92,7 +92,7 @@ Public Class ClinicalTests
     End Sub
 
     <Fact>
-    Public Sub J27_ServerTimeAsHoursMinutesSeconds()
+    Public Sub ServerTimeAsHoursMinutesSeconds()
         Connect()
         swglobals.gTimeOffset = 0
         Dim serverTime As String = swglobals.GetServerTime()
@@ -105,7 +105,7 @@ End Class
 Public Class BillingTests
 
     <Fact>
-    Public Sub J16_PaidClaimSettlesAndUnpaidStaysOpen()
+    Public Sub PaidClaimSettlesAndUnpaidStaysOpen()
         Clear("billing_settings", "patient_claims", "patient_claims_payments", "patient_payment_detail", "patient_claims_status")
         Exec("insert into patient_claims (claim_id, total_amt, status) values (1, 200, 'Open')")
         Exec("insert into patient_claims (claim_id, total_amt, status) values (2, 100, 'Open')")
@@ -126,7 +126,7 @@ Public Class BillingTests
     End Sub
 
     <Fact>
-    Public Sub J17_MembershipBillIsInsertedThenUpdated()
+    Public Sub MembershipBillIsInsertedThenUpdated()
         Clear("patient_membership_bill")
         swglobals.SetMembershipBill("4", "9", "50.00", "'3/1/2024'", "X1", "***1111", "VISA", "Not Paid", 50D, "N")
         Assert.Equal(50D, CDec(Scalar("select amt_due from patient_membership_bill where patient_membership_bill_id = 9")))
@@ -145,7 +145,7 @@ End Class
 Public Class LicenceTests
 
     <Fact>
-    Public Sub J24_LicencePartsAndAWrongKeyRefused()
+    Public Sub LicencePartsAndAWrongKeyRefused()
         Clear("providers", "offices", "license_info")
         Exec("insert into providers (provider_id, last_name, first_name) values (1, 'Smith', 'Ann')")
         Exec("insert into offices (office_id, name, address1) values (1, 'Main', '1 Main St')")

@@ -6,7 +6,7 @@ Public Class NetworkJobsTests
     Private Shared ReadOnly NtpEpoch As New DateTime(1900, 1, 1)
 
     <Fact>
-    Public Sub J22_PortalAccountsAndClientLink()
+    Public Sub PortalAccountsAndClientLink()
         Clear("online_interfaces")
         Exec("insert into online_interfaces (provider_id, vendor_id, physiotec_id) values (7, 2, 'CLM7')")
         Assert.True(swglobals.GetPhysiotecClmID(7))
@@ -23,7 +23,7 @@ Public Class NetworkJobsTests
     End Sub
 
     <Fact>
-    Public Sub J22_CallWithoutTheIssuedTokenIsRefused()
+    Public Sub CallWithoutTheIssuedTokenIsRefused()
         swglobals.gPhysiotecToken = "made-up"
         Using closer As Timer = WindowJobsTests.CloseMessageBoxes()
             Assert.Equal("", swglobals.getPhysiotecResponse("https://v4.api.physiotec.ca/api/v3/?action=GetUsers&entity=1&clm_id=1", "", False, "GET"))
@@ -31,13 +31,13 @@ Public Class NetworkJobsTests
     End Sub
 
     <Fact>
-    Public Sub J27_TimeServerClock()
+    Public Sub TimeServerClock()
         Dim ntpTime As DateTime = swglobals.getTime("time-b.nist.gov", TimeSpan.TicksPerSecond, NtpEpoch)
         Assert.True(Math.Abs((ntpTime - DateTime.UtcNow).TotalSeconds) < 1)
     End Sub
 
     <Fact>
-    Public Sub J27_InSyncUntilTheServerClockIsSetOff()
+    Public Sub InSyncUntilTheServerClockIsSetOff()
         Connect()
         swglobals.gTimeOffset = 0
         Dim offsetFile As String = Environment.GetEnvironmentVariable("NTP_OFFSET_FILE")

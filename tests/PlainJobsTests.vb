@@ -4,7 +4,7 @@ Imports System.IO
 Public Class PlainJobsTests
 
     <Fact>
-    Public Sub J1_NullSafeReadsAndQuoting()
+    Public Sub NullSafeReadsAndQuoting()
         Assert.Equal("", swglobals.sNullToEmpty(DBNull.Value))
         Assert.Equal("abc", swglobals.sNullToEmpty("abc"))
         Assert.Equal(0, swglobals.intNullToEmpty(DBNull.Value))
@@ -19,7 +19,7 @@ Public Class PlainJobsTests
     End Sub
 
     <Fact>
-    Public Sub J4_StaticListsEndWithTheirBlankEntry()
+    Public Sub StaticListsEndWithTheirBlankEntry()
         swglobals.LoadComboBoxStaticValues()
         ' Slot 68: the status value set, with "Suspended" kept beside "Mistake".
         Dim statuses As swglobals.structComboBoxValues = swglobals.ComboBoxStaticValues(68)
@@ -28,7 +28,7 @@ Public Class PlainJobsTests
     End Sub
 
     <Fact>
-    Public Sub J34_MessageWords()
+    Public Sub MessageWords()
         Assert.Equal(196613, swglobals.MAKELONG(5, 3))
         Dim lo As Short, hi As Short
         swglobals.SplitInteger(&H30005, lo, hi)
@@ -37,7 +37,7 @@ Public Class PlainJobsTests
     End Sub
 
     <Fact>
-    Public Sub J35_DemographicCoding()
+    Public Sub DemographicCoding()
         Assert.Equal("39", swglobals.CalcAge(#3/15/1980#, #3/10/2020#))
         Assert.Equal("40", swglobals.CalcAge(#3/15/1980#, #3/15/2020#))
         Assert.Equal("2028-9", swglobals.getRaceCode("Asian"))
@@ -48,7 +48,7 @@ Public Class PlainJobsTests
     End Sub
 
     <Fact>
-    Public Sub J25_HashFileInBase64AndHex()
+    Public Sub HashFileInBase64AndHex()
         Dim source As String = Path.GetTempFileName()
         Dim hashFile As String = Path.GetTempFileName()
         File.WriteAllText(source, "abc")
@@ -60,14 +60,14 @@ Public Class PlainJobsTests
     End Sub
 
     <Fact>
-    Public Sub J21_WorkingDaysSkipWeekends()
+    Public Sub WorkingDaysSkipWeekends()
         ' Friday 2024-03-01 to Monday 2024-03-11: 6 working days.
         Assert.Equal(6, swglobals.WorkingDays(#3/1/2024#, #3/11/2024#))
         Assert.Equal(0, swglobals.WorkingDays(#3/11/2024#, #3/1/2024#))
     End Sub
 
     <Fact>
-    Public Sub J23_KioskTranslations()
+    Public Sub KioskTranslations()
         Dim spanish As New swglobals.TranslationItemStruct With {.LanguageId = 2, .EnglishString = "Name", .TranslationString = "Nombre"}
         Dim control As New swglobals.TranslationControlItemStruct With {.ControlId = 10, .TranslationArray = New ArrayList From {spanish}}
         swglobals.gLanguageTranslationsArray = New ArrayList From {control}
@@ -88,7 +88,7 @@ End Class
 Public Class CardPaymentTests
 
     <Fact>
-    Public Sub J18_CommandLinesCarryTheCredentialsAndAmount()
+    Public Sub CommandLinesCarryTheCredentialsAndAmount()
         Dim vault As String = swglobals.XC_ArchiveVaultAdd("user1", "pw1")
         Assert.StartsWith("/TRANSACTIONTYPE:ArchiveVaultAdd ", vault)
         Assert.Contains(" /USERID:user1 /PASSWORD:pw1 ", vault)
@@ -103,7 +103,7 @@ Public Class CardPaymentTests
     End Sub
 
     <Fact>
-    Public Sub J18_ResultParsersReadTheirElements()
+    Public Sub ResultParsersReadTheirElements()
         Dim result As String = "<XCResult><RESULT>SUCCESS</RESULT><DESCRIPTION>Approved</DESCRIPTION><XCACCOUNTID>XAW0001</XCACCOUNTID>" &
             "<APPROVALCODE>123456</APPROVALCODE><ACCOUNT>***1111</ACCOUNT><ACCOUNTTYPE>VISA</ACCOUNTTYPE>" &
             "<APPROVEDAMOUNT>12.50</APPROVEDAMOUNT><XCTRANSACTIONID>T9</XCTRANSACTIONID><BALANCE>0.00</BALANCE></XCResult>"

@@ -16,7 +16,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J7_CopyPriorVisitCopiesRowsAndComplaints()
+    Public Sub CopyPriorVisitCopiesRowsAndComplaints()
         Clear("visits", "soap", "phys_exam_diagnosis", "patient_complaints", "patient_complaints_detail", "visits_large_text")
         swglobals.gComplaintCopyLevel = "All"
         swglobals.gCopyReviewOfSystems = False
@@ -51,7 +51,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J7_ExcludedCustomScreenIsNotCopied()
+    Public Sub ExcludedCustomScreenIsNotCopied()
         Clear("visits", "phys_exam_custom", "patient_complaints")
         SetCopyTemplates()
         Exec("insert into visits (visit_id, patient_id, case_id) values (3, 1, 2)")
@@ -67,7 +67,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J8_DeleteVisitRemovesItsRowsAndAudits()
+    Public Sub DeleteVisitRemovesItsRowsAndAudits()
         Clear("visits", "soap", "patient_complaints", "patient_complaints_detail", "audit")
         Exec("insert into visits (visit_id, patient_id, case_id) values (5, 1, 2)")
         Exec("insert into visits (visit_id, patient_id, case_id) values (6, 1, 2)")
@@ -85,7 +85,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J9_VisitLinksToThatDaysAppointment()
+    Public Sub VisitLinksToThatDaysAppointment()
         Clear("visits", "appointments")
         Exec("insert into visits (visit_id, patient_id, case_id, visit_date) values (7, 1, 2, '3/4/2024')")
         Exec("insert into appointments (appointment_id, patient_id, case_id, start_dt) values (20, 1, 2, '3/4/2024 10:00')")
@@ -99,7 +99,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J9_SchedulerCheckInMakesAWalkInThenChecksItIn()
+    Public Sub SchedulerCheckInMakesAWalkInThenChecksItIn()
         Clear("cases", "scheduler_settings", "visit_type", "appointments", "patient")
         Exec("insert into cases (case_id, patient_id, provider_id) values (2, 1, 4)")
         Exec("insert into scheduler_settings (walkin_visit_type_id, scheduler_time_interval, appt_time_interval, walkin_appointment_variance) values (5, 15, 30, 10)")
@@ -116,7 +116,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J10_CheckInBoardInOutRemove()
+    Public Sub CheckInBoardInOutRemove()
         Clear("checked_in")
         swglobals.gSystemOfficeId = 1
         swglobals.CreateChiroWriteCheckin(1, 2, 4, 5, 20, 3, "In")
@@ -129,7 +129,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J10_ArrivalExportLine()
+    Public Sub ArrivalExportLine()
         Clear("patient", "cases", "system_settings", "export_kiosk")
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
@@ -148,7 +148,7 @@ Public Class VisitJobsTests
     End Sub
 
     <Fact>
-    Public Sub J11_WorkflowScreensWithData()
+    Public Sub WorkflowScreensWithData()
         Clear("visit_screens")
         swglobals.gnCurrentVisitId = 9
         swglobals.MaintainVisitScreenInfo(True, 40)
@@ -163,7 +163,7 @@ End Class
 Public Class NoteJobsTests
 
     <Fact>
-    Public Sub J6_ComplaintNarrativeOfAVisit()
+    Public Sub ComplaintNarrativeOfAVisit()
         Clear("visits", "patient_complaints", "patient_complaints_detail", "image_areas", "image_areas_options", "image_areas_options_types", "image_option_types")
         Exec("insert into visits (visit_id, patient_id, case_id) values (3, 1, 2)")
         Exec("insert into image_areas (image_areas_id, description) values (4, 'Knee')")
@@ -187,7 +187,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J5_DailyLivingWordingOnControls()
+    Public Sub DailyLivingWordingOnControls()
         Clear("language", "daily_living_text", "daily_living_text2", "daily_living_1_to_10_text")
         Exec("insert into language (language_id, description) values (1, 'English')")
         Exec("insert into language (language_id, description) values (2, 'Spanish')")
@@ -219,7 +219,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J14_MedicationsAndAllergiesForANote()
+    Public Sub MedicationsAndAllergiesForANote()
         Clear("visits", "patient_medications", "patient_medication_allergy")
         Exec("insert into visits (visit_id, patient_id, visit_date) values (3, 1, '3/4/2024')")
         Exec("insert into patient_medications (patient_id, medication, effective_dt) values (1, 'Ibuprofen', '1/1/2024')")
@@ -245,7 +245,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J36_TreatmentTextWithDiagnosis()
+    Public Sub TreatmentTextWithDiagnosis()
         Clear("diagnostic_codes")
         Exec("insert into diagnostic_codes (diagnostic_id, code, description) values (12, 'M54.5', 'Low back pain')")
         Assert.Equal("{\rtf1 \b Massage \b0 \par      once every 2 Weeks for 15 minutes \par     duration of 3 weeks \par     for diagnosis M54.5 - Low back pain }",
@@ -255,7 +255,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J39_J40_DynamicComboAndPaymentCategory()
+    Public Sub DynamicComboAndPaymentCategory()
         Clear("dynamic_combos_options", "scheduler_settings")
         Exec("insert into dynamic_combos_options (dynamic_combo_id, description, sequence_no) values (4, 'second', 2)")
         Exec("insert into dynamic_combos_options (dynamic_combo_id, description, sequence_no) values (4, 'first', 1)")
@@ -268,7 +268,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J20_SignatureMainProviderAccidentDate()
+    Public Sub SignatureMainProviderAccidentDate()
         Clear("providers", "cases")
         Dim png As New IO.MemoryStream
         Call New Bitmap(3, 2).Save(png, Imaging.ImageFormat.Png)
@@ -322,7 +322,7 @@ Public Class NoteJobsTests
     ' The page goes to Process.Start, which can't open an address under Mono here (there is no
     ' shell to hand it to); the code logs the visit only after the page starts, so nothing is logged.
     <Fact>
-    Public Sub J28_PatientEducationPageHandedToTheShell()
+    Public Sub PatientEducationPageHandedToTheShell()
         Clear("education", "patient_education")
         Exec("insert into education (education_id, description, status, external_source, launch_path, append_to_url) values (5, 'MedlinePlus', 'Active', 'Y', 'https://example.org/connect', '&lang=en')")
         Dim grid As New C1.Win.C1FlexGrid.C1FlexGrid
@@ -337,7 +337,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J38_UpdateScriptAppliedBatchByBatch()
+    Public Sub UpdateScriptAppliedBatchByBatch()
         Clear("labels")
         swglobals.gMdiStatusBar = New StatusBar
         Dim script As String = Path.GetTempFileName()
@@ -355,7 +355,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J12_StatusRowsDecideWhatIsShown()
+    Public Sub StatusRowsDecideWhatIsShown()
         Clear("clinical_decisions", "clinical_decisions_status", "clinical_decisions_assign", "patient")
         Exec("insert into patient (patient_id, last_name) values (1, 'Doe')")
         Exec("insert into clinical_decisions (decision_id, status, rule_type, decision_sql) values (6, 'Active', 'Decision', 'select patient_id from patient where patient_id = XXXXXX')")
@@ -380,7 +380,7 @@ Public Class NoteJobsTests
     End Sub
 
     <Fact>
-    Public Sub J3_ReloadsRefillTheirOwnSlots()
+    Public Sub ReloadsRefillTheirOwnSlots()
         Clear("categories", "alert_types", "patient_orders", "patient_medication_allergy")
         swglobals.LoadComboBoxValues()
         Exec("insert into categories (category_id, description, cat_type, sequence_no) values (1, 'Phrases A', 'Phrases', 1)")

@@ -26,7 +26,7 @@ Public Class WindowJobsTests
     End Function
 
     <Fact>
-    Public Sub J30_TabKeepsAStackOfForms()
+    Public Sub TabKeepsAStackOfForms()
         swglobals.gCallFromScheduler = False
         swglobals.gMdiStatusBar = New StatusBar With {.Text = "busy"}
         Dim page As C1DockingTabPage = NewTabPage()
@@ -49,7 +49,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J30_SearchScreenUnderSummaryRemovesTheFormBelow()
+    Public Sub SearchScreenUnderSummaryRemovesTheFormBelow()
         swglobals.gCallFromScheduler = False
         swglobals.gMdiStatusBar = New StatusBar
         Dim page As C1DockingTabPage = NewTabPage()
@@ -62,7 +62,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J30_SchedulerModeEmbedsTheFormAndThePageRecordsIt()
+    Public Sub SchedulerModeEmbedsTheFormAndThePageRecordsIt()
         swglobals.gCallFromScheduler = True
         Try
             Dim page As C1DockingTabPage = NewTabPage()
@@ -78,7 +78,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J30_NewPatientTabGetsTheNextColourAndThePatient()
+    Public Sub NewPatientTabGetsTheNextColourAndThePatient()
         swglobals.gTabColors = New ArrayList
         swglobals.LoadTabColors()
         Assert.Equal(20, swglobals.gTabColors.Count)
@@ -108,7 +108,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J29_InfoIconsOnEveryDataRow()
+    Public Sub InfoIconsOnEveryDataRow()
         Dim grid As New C1FlexGrid
         grid.Rows.Count = 3
         grid.Cols.Count = 2
@@ -128,7 +128,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J31_WorkflowPanelShowsAndHides()
+    Public Sub WorkflowPanelShowsAndHides()
         swglobals.gMdiWindowHandle = New Form With {.IsMdiContainer = True}
         swglobals.gWfPnlNavigation = New Panel With {.Visible = False}
         swglobals.gWfSplitter1 = New Splitter With {.Visible = False}
@@ -152,7 +152,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J31_CenterMdiWindowPlacesTheChild()
+    Public Sub CenterMdiWindowPlacesTheChild()
         swglobals.gMdiWindowHandle = Nothing
         Dim alone As New Form
         swglobals.CenterMdiWindow(alone)
@@ -167,7 +167,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J31_GradientFollowsTheColourScheme()
+    Public Sub GradientFollowsTheColourScheme()
         Dim bmp As New Bitmap(20, 20)
         Using g As Graphics = Graphics.FromImage(bmp)
             swglobals.gColorScheme = 0
@@ -183,7 +183,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J31_HourGlassAndErrorBox()
+    Public Sub HourGlassAndErrorBox()
         swglobals.HourGlass(True)
         Assert.Same(Cursors.WaitCursor, Cursor.Current)
         swglobals.HourGlass(False)
@@ -196,7 +196,7 @@ Public Class WindowJobsTests
     ' Tooltip styling and screen grabs call user32 and gdi32, which this machine doesn't have: the
     ' calls get as far as Windows' own functions and fail there.
     <Fact>
-    Public Sub J32_J33_WindowsOnlyCallsStopAtUser32()
+    Public Sub WindowsOnlyCallsStopAtUser32()
         Dim tip As New ToolTip
         Assert.ThrowsAny(Of Exception)(Sub() swglobals.SetBackColor(tip, Color.Red))
         Using host As New Form With {.Size = New Size(200, 150)}
@@ -207,7 +207,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J37_UncPathForAPathUnderAShare()
+    Public Sub UncPathForAPathUnderAShare()
         Dim conf As String = Path.GetTempFileName()
         File.WriteAllText(conf, "[global]" & vbLf & "path = /" & vbLf & "[docs]" & vbLf & "   path = /srv/shared" & vbLf & "[deep]" & vbLf & "path = /srv/shared/scans/" & vbLf)
         Melralin.Solutions.sharplibrary.ShareCollection.ConfigFile = conf
@@ -221,7 +221,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub J26_EncryptionIsLockedUntilUnlocked()
+    Public Sub EncryptionIsLockedUntilUnlocked()
         Dim key As String = "000102030405060708090A0B0C0D0E0F"
         Assert.True(String.IsNullOrEmpty(swglobals.EncryptionAESFile("secret", 1, key, "aes", "ecb", "hex", 0, 128, "", "")))
 
