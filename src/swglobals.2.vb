@@ -361,7 +361,7 @@ Partial Public Class swglobals
             iKey = intNullToEmpty(dr(sColumnName))
             ' A null MAX, meaning no rows or only null values, reaches here as 0 through
             ' intNullToEmpty, so an empty table and a stored maximum of 0 both start keys at 1.
-            If iKey = 0 Or iKey = 0 Then
+            If iKey = 0 Then
                 iKey = 1
             Else
                 ' At Int32.MaxValue this addition raises an OverflowException, because Visual
@@ -395,7 +395,7 @@ Partial Public Class swglobals
             ' As in GetKey, a null MIN reads as 0, and a MIN outside the Integer range throws.
             iKey = intNullToEmpty(dr(sColumnName))
             ' An empty table and a stored minimum of 0 both start the downward sequence at -1.
-            If iKey = 0 Or iKey = 0 Then
+            If iKey = 0 Then
                 iKey = -1
             Else
                 ' At Int32.MinValue this subtraction raises an OverflowException.

@@ -153,10 +153,7 @@ Partial Public Class swglobals
 
         ' COLOR SCHEME
 
-        DataTypeChosen = WM_SETREDRAW
-        ' The slot number set just above is WM_SETREDRAW, whose value &HB is 11, so the color
-        ' scheme list fills slot 11 between security (10) and treatment categories (12);
-        ' changing that constant would move this list to another slot.
+        DataTypeChosen = 11
         FieldNameClause = "color_scheme"
         MasterTableName = "name"
         SortBy = "name"
