@@ -416,12 +416,9 @@ Partial Public Class swglobals
 
         Dim myLgBrush As New Drawing2D.LinearGradientBrush(rect, cStart, cEnd, lMode)
 
-        Dim ltBrush As Brush = myLgBrush
-
-        g.FillRectangle(ltBrush, 0, 0, ctl.Width, ctl.Height)
+        g.FillRectangle(myLgBrush, 0, 0, ctl.Width, ctl.Height)
 
         myLgBrush.Dispose()
-        ltBrush.Dispose()
         g.Dispose()
 
     End Sub
@@ -463,13 +460,10 @@ Partial Public Class swglobals
 
         Dim myLgBrush As New Drawing2D.LinearGradientBrush(rect, cStart, cEnd, lMode)
 
-        Dim ltBrush As Brush = myLgBrush
-
-        e.Graphics.FillRectangle(ltBrush, 0, 0, ctl.Width, ctl.Height)
+        e.Graphics.FillRectangle(myLgBrush, 0, 0, ctl.Width, ctl.Height)
 
 
         myLgBrush.Dispose()
-        ltBrush.Dispose()
         g.Dispose()
 
     End Sub
@@ -507,12 +501,9 @@ Partial Public Class swglobals
 
         Dim myLgBrush As New Drawing2D.LinearGradientBrush(rect, cStart, cEnd, lMode)
 
-        Dim ltBrush As Brush = myLgBrush
-
-        e.Graphics.FillRectangle(ltBrush, e.ClipRectangle)
+        e.Graphics.FillRectangle(myLgBrush, e.ClipRectangle)
 
         myLgBrush.Dispose()
-        ltBrush.Dispose()
 
     End Sub
 
@@ -723,7 +714,7 @@ Partial Public Class swglobals
 
         ' And binds tighter than Or, so this is low16 Or (high16 * 65536). low 5 with high 3
         ' gives 196613. A high part of &H8000 or more overflows Integer and throws.
-        Return low And HWND_BROADCAST Or (high And HWND_BROADCAST) * &H10000
+        Return low And &HFFFF Or (high And &HFFFF) * &H10000
 
     End Function
 

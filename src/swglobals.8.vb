@@ -22,7 +22,6 @@ Partial Public Class swglobals
         Dim myReader As SqlClient.SqlDataReader
         Dim strSQL As String
         Dim sNewValue As String = ""
-        Dim staTempString() As String
         Dim bRTF As Boolean = (Style = 1)
 
         If bRTF Then
@@ -36,7 +35,7 @@ Partial Public Class swglobals
                 sResult = Freq.Substring(6, Freq.Length - 6)
             End If
         End If
-        sNewValue = sNewValue & "\b " & (Treatment) & " \b0 \par "
+        sNewValue = sNewValue & "\b " & Treatment & " \b0 \par "
 
         If Count <> "" And sResult = "" Then
             sNewValue = sNewValue & "     " & Count & "x"
@@ -90,8 +89,7 @@ Partial Public Class swglobals
             myReader = dbHelper.ExecuteReader(gDBConnection2, CommandType.Text, strSQL)
             ' Each matching diagnosis row appends another "for diagnosis code - description" line.
             Do While myReader.Read
-                staTempString = {sNewValue, " \par     for diagnosis ", sNullToEmpty(myReader.Item(0)), " - ", sNullToEmpty(myReader.Item(1))}
-                sNewValue = String.Concat(staTempString)
+                sNewValue = sNewValue & " \par     for diagnosis " & sNullToEmpty(myReader.Item(0)) & " - " & sNullToEmpty(myReader.Item(1))
             Loop
             myReader.Close()
         End If
@@ -406,7 +404,7 @@ Partial Public Class swglobals
         End If
         Dim window As NativeWindow = GetNativeWindow(toolTip)
         ' SetWindowLong replaces the whole style value instead of adding bits to it.
-        SetWindowLong(window.Handle, GWL_STYLE, &H80000060)
+        SetWindowLong(window.Handle, GWL_STYLE, CInt(WS_POPUP Or TTS_BALLOON Or TTS_NOFADE))
     End Sub
 
     Public Shared Sub SetBackColor(ByVal toolTip As ToolTip, ByVal color As color)
@@ -436,7 +434,6 @@ Partial Public Class swglobals
         Dim sqlstr As String
         Dim lPatientId As Integer
         Dim lCaseId As Integer
-        Dim arrComplaints As New ArrayList
         sqlstr = "select patient_id, case_id from visits where visit_id = " & VisitId.ToString
         dr = dbHelper.ExecuteReader(gDBConnection2, CommandType.Text, sqlstr)
         ' With no matching visit, patient and case stay 0 and are still passed on. With several
@@ -446,17 +443,14 @@ Partial Public Class swglobals
             lCaseId = intNullToEmpty(dr.Item(1))
         End While
         dr.Close()
-        arrComplaints = PatientComplaintsPopulate(lPatientId, lCaseId, VisitId)
-        Return arrComplaints
+        Return PatientComplaintsPopulate(lPatientId, lCaseId, VisitId)
     End Function
 
     ''' <summary>
     ''' Uses the current visit, case and patient globals, so they must be set before this is called.
     ''' </summary>
     Public Shared Function PatientComplaintsPopulate() As ArrayList
-        Dim arrComplaints As New ArrayList
-        arrComplaints = PatientComplaintsPopulate(gnCurrentPatientId, gnCurrentCaseId, gnCurrentVisitId)
-        Return arrComplaints
+        Return PatientComplaintsPopulate(gnCurrentPatientId, gnCurrentCaseId, gnCurrentVisitId)
     End Function
 
 End Class
