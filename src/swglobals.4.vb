@@ -201,7 +201,6 @@ Partial Public Class swglobals
 
     Public Shared Sub GetImagesForInfoIcon(ByRef fg As C1.Win.C1FlexGrid.C1FlexGrid)
 
-        Dim displayicon As Image
         ' The grid must have a column named "info".
         Dim fgcolInfo As C1.Win.C1FlexGrid.Column = fg.Cols("info")
 
@@ -215,8 +214,7 @@ Partial Public Class swglobals
             For Each Row As C1.Win.C1FlexGrid.Row In fg.Rows
                 ' Row 0 is the header and gets no icon.
                 If Row.Index > 0 Then
-                    displayicon = gInfoIcon
-                    fg.SetCellImage(Row.Index, fgcolInfo.Index, displayicon)
+                    fg.SetCellImage(Row.Index, fgcolInfo.Index, gInfoIcon)
                 End If
             Next
         Catch
@@ -226,7 +224,6 @@ Partial Public Class swglobals
 
     Public Shared Sub GetImagesForInfoIcon(ByRef fg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal InfoIcon As System.Drawing.Bitmap)
 
-        Dim displayicon As Image
         Dim fgcolInfo As C1.Win.C1FlexGrid.Column = fg.Cols("info")
 
         fgcolInfo.Width = 49
@@ -237,8 +234,7 @@ Partial Public Class swglobals
         Try
             For Each Row As C1.Win.C1FlexGrid.Row In fg.Rows
                 If Row.Index > 0 Then
-                    displayicon = InfoIcon
-                    fg.SetCellImage(Row.Index, fgcolInfo.Index, displayicon)
+                    fg.SetCellImage(Row.Index, fgcolInfo.Index, InfoIcon)
                 End If
             Next
         Catch
@@ -292,7 +288,7 @@ Partial Public Class swglobals
         ' The four big-endian bytes go in reverse into the low half of an eight-byte buffer so
         ' BitConverter reads them as an unsigned count on little-endian hardware.
         For idx = 0 To 3
-            partitionIntArray((3 - idx)) = arraySource((startIdx + idx))
+            partitionIntArray(3 - idx) = arraySource(startIdx + idx)
 
         Next
 
@@ -303,7 +299,7 @@ Partial Public Class swglobals
         Dim partitionMaskedArray As Byte() = New Byte(7) {}
 
         For idx = 4 To 7
-            partitionMaskedArray((7 - idx)) = arraySource((startIdx + idx))
+            partitionMaskedArray(7 - idx) = arraySource(startIdx + idx)
         Next
 
         maskedsection = BitConverter.ToUInt64(partitionMaskedArray, 0)
@@ -328,19 +324,19 @@ Partial Public Class swglobals
         Dim integerPortion As ULong = currentTicks \ CULng(ticksPersecond)
         Dim maskedPortion As ULong = Convert.ToUInt64(((currentTicks Mod ticksPersecond) * 4294967296) / (ticksPersecond))
 
-        Dim IntegerPortionBytes As [Byte]() = System.BitConverter.GetBytes(integerPortion)
-        Dim maskedPortionBytes As [Byte]() = System.BitConverter.GetBytes(maskedPortion)
+        Dim integerPortionBytes As Byte() = BitConverter.GetBytes(integerPortion)
+        Dim maskedPortionBytes As Byte() = BitConverter.GetBytes(maskedPortion)
 
         Dim idx As Integer
         ' Copies the low four bytes in reverse so bytes 40-47 hold seconds then fraction in
         ' network byte order.
         For idx = 3 To 0 Step -1
-            packet((40 + idx)) = IntegerPortionBytes((3 - idx))
+            packet(40 + idx) = integerPortionBytes(3 - idx)
 
         Next
 
         For idx = 7 To 4 Step -1
-            packet((40 + idx)) = maskedPortionBytes((7 - idx))
+            packet(40 + idx) = maskedPortionBytes(7 - idx)
 
         Next
 

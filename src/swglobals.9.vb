@@ -842,7 +842,6 @@ Partial Public Class swglobals
         ' scale this shot to same factor as in use for other images (if different based on monitor resolution)
         Dim ScalingMultiplier As New ScalingFactor
         Dim ScaleFactor As Decimal = ScalingMultiplier.GetScalingFactor
-        Dim IntScaleFacotr As Integer = ScaleFactor * 100
         Dim xOffset As Integer = 0
         Dim yOffset As Integer = 0
         Dim addWidth As Integer = 0
