@@ -9,32 +9,32 @@ Imports melralin.solutions.swdbhelper.dbHelper
 Partial Public Class swglobals
 
     Public Shared Sub ReLoadPatientLabs()
-        Dim nCol As Integer
-        Dim sChildColName As String
-        Dim sParentColNames As String
-        Dim sDescriptionColNames As String
+        Dim nKey As Integer
+        Dim sCodeColumn As String
+        Dim sDescriptionColumn As String
+        Dim AlternateName As String
         Dim sTableName As String
 
-        nCol = 41
-        sChildColName = "patient_order_id"
-        sParentColNames = "order_type"
-        sDescriptionColNames = "order_type"
+        nKey = 41
+        sCodeColumn = "patient_order_id"
+        sDescriptionColumn = "order_type"
+        AlternateName = "order_type"
         sTableName = "patient_orders"
 
         ' Slot 41 of ComboBoxValues must already exist. The lists are cleared so the reload starts
         ' from empty.
-        ComboBoxValues(nCol).Description.Clear(ComboBoxValues(nCol).Description, 0, ComboBoxValues(nCol).Description.Length)
-        ComboBoxValues(nCol).nCodeValue.Clear(ComboBoxValues(nCol).nCodeValue, 0, ComboBoxValues(nCol).nCodeValue.Length)
-        ComboBoxValues(nCol).sCodeValue.Clear(ComboBoxValues(nCol).sCodeValue, 0, ComboBoxValues(nCol).sCodeValue.Length)
+        ComboBoxValues(nKey).Description.Clear(ComboBoxValues(nKey).Description, 0, ComboBoxValues(nKey).Description.Length)
+        ComboBoxValues(nKey).nCodeValue.Clear(ComboBoxValues(nKey).nCodeValue, 0, ComboBoxValues(nKey).nCodeValue.Length)
+        ComboBoxValues(nKey).sCodeValue.Clear(ComboBoxValues(nKey).sCodeValue, 0, ComboBoxValues(nKey).sCodeValue.Length)
 
-        SelectComboBoxValuesWhere(nCol, sTableName, sChildColName, sParentColNames, DataType.DT_Number, sDescriptionColNames, " patient_id = 0 ", "create_dt desc")
+        SelectComboBoxValuesWhere(nKey, sTableName, sCodeColumn, sDescriptionColumn, DataType.DT_Number, AlternateName, " patient_id = 0 ", "create_dt desc")
     End Sub
 
     Public Shared Sub ReLoadPatientLabsItems(ByVal PatientOrderId As String)
-        Dim nCol As Integer
-        Dim sChildColName As String
-        Dim sParentColNames As String
-        Dim sDescriptionColNames As String
+        Dim nKey As Integer
+        Dim sCodeColumn As String
+        Dim sDescriptionColumn As String
+        Dim AlternateName As String
         Dim sTableName As String
         Dim nOrderId As Long
 
@@ -50,40 +50,40 @@ Partial Public Class swglobals
             PatientOrderId = "0"
         End If
 
-        nCol = 42
+        nKey = 42
 
-        sChildColName = "order_id"
-        sParentColNames = "description"
-        sDescriptionColNames = "description"
+        sCodeColumn = "order_id"
+        sDescriptionColumn = "description"
+        AlternateName = "description"
         sTableName = "patient_orders"
 
         ' Slot 42 of ComboBoxValues must already exist.
-        ComboBoxValues(nCol).Description.Clear(ComboBoxValues(nCol).Description, 0, ComboBoxValues(nCol).Description.Length)
-        ComboBoxValues(nCol).nCodeValue.Clear(ComboBoxValues(nCol).nCodeValue, 0, ComboBoxValues(nCol).nCodeValue.Length)
-        ComboBoxValues(nCol).sCodeValue.Clear(ComboBoxValues(nCol).sCodeValue, 0, ComboBoxValues(nCol).sCodeValue.Length)
+        ComboBoxValues(nKey).Description.Clear(ComboBoxValues(nKey).Description, 0, ComboBoxValues(nKey).Description.Length)
+        ComboBoxValues(nKey).nCodeValue.Clear(ComboBoxValues(nKey).nCodeValue, 0, ComboBoxValues(nKey).nCodeValue.Length)
+        ComboBoxValues(nKey).sCodeValue.Clear(ComboBoxValues(nKey).sCodeValue, 0, ComboBoxValues(nKey).sCodeValue.Length)
 
-        SelectComboBoxValuesWhere(nCol, sTableName, sChildColName, sParentColNames, DataType.DT_Number, sDescriptionColNames, " and patient_order_id = " & PatientOrderId, "description")
+        SelectComboBoxValuesWhere(nKey, sTableName, sCodeColumn, sDescriptionColumn, DataType.DT_Number, AlternateName, " and patient_order_id = " & PatientOrderId, "description")
     End Sub
 
     Public Shared Sub ReLoadAllergyCategories()
-        Dim nCol As Integer
-        Dim sChildColName As String
-        Dim sParentColNames As String
-        Dim sDescriptionColNames As String
+        Dim nKey As Integer
+        Dim sCodeColumn As String
+        Dim sDescriptionColumn As String
+        Dim AlternateName As String
         Dim sTableName As String
 
-        nCol = 43
-        sChildColName = "medication"
-        sParentColNames = "medication"
-        sDescriptionColNames = "medication"
+        nKey = 43
+        sCodeColumn = "medication"
+        sDescriptionColumn = "medication"
+        AlternateName = "medication"
         sTableName = "patient_medication_allergy"
 
         ' Slot 43 of ComboBoxValues must already exist.
-        ComboBoxValues(nCol).Description.Clear(ComboBoxValues(nCol).Description, 0, ComboBoxValues(nCol).Description.Length)
-        ComboBoxValues(nCol).nCodeValue.Clear(ComboBoxValues(nCol).nCodeValue, 0, ComboBoxValues(nCol).nCodeValue.Length)
-        ComboBoxValues(nCol).sCodeValue.Clear(ComboBoxValues(nCol).sCodeValue, 0, ComboBoxValues(nCol).sCodeValue.Length)
+        ComboBoxValues(nKey).Description.Clear(ComboBoxValues(nKey).Description, 0, ComboBoxValues(nKey).Description.Length)
+        ComboBoxValues(nKey).nCodeValue.Clear(ComboBoxValues(nKey).nCodeValue, 0, ComboBoxValues(nKey).nCodeValue.Length)
+        ComboBoxValues(nKey).sCodeValue.Clear(ComboBoxValues(nKey).sCodeValue, 0, ComboBoxValues(nKey).sCodeValue.Length)
 
-        SelectComboBoxValuesWhere(nCol, sTableName, sChildColName, sParentColNames, DataType.DT_String, sDescriptionColNames, "", "medication")
+        SelectComboBoxValuesWhere(nKey, sTableName, sCodeColumn, sDescriptionColumn, DataType.DT_String, AlternateName, "", "medication")
     End Sub
 
     Public Shared Sub LaunchMedline(ByVal type As Integer, fg As C1.Win.C1FlexGrid.C1FlexGrid)
