@@ -329,7 +329,7 @@ Partial Public Class swglobals
 
                 'This is for handling multiple lab results
                 If LabResultList.Items.Count > 0 Then
-                    Dim somethingelse As String
+                    Dim labSeparator As String
                     ' The join mode comes only from the first lab row's and_or. "OR" builds one
                     ' subquery in which any listed test may match. Any other value, an empty one
                     ' included, joins a separate aliased copy of patient_lab_results per row, so
@@ -337,7 +337,7 @@ Partial Public Class swglobals
                     If LabResultList.Items(0).SubItems(3).Text = "OR" Then
 
                         ' This separator goes before every lab item except the first.
-                        somethingelse = "OR "
+                        labSeparator = "OR "
 
                         If Where = " Where " Then
                             Where &= "p.patient_id IN (SELECT p_results.patient_id FROM patient_lab_results p_results WHERE p_results.patient_id = p.patient_id AND p_results.numeric_result='Y' AND ("
@@ -350,7 +350,7 @@ Partial Public Class swglobals
                                         Where &= ") "
                                     End If
                                 Else
-                                    Where &= somethingelse & "(p_results.test_name = '" & myListViewItem.SubItems(0).Text & "' AND convert(float, p_results.test_result_value) " & myListViewItem.SubItems(1).Text & " " & myListViewItem.SubItems(2).Text
+                                    Where &= labSeparator & "(p_results.test_name = '" & myListViewItem.SubItems(0).Text & "' AND convert(float, p_results.test_result_value) " & myListViewItem.SubItems(1).Text & " " & myListViewItem.SubItems(2).Text
                                     If includeDates <> Nothing Then
                                         Where &= " AND p_results.test_date BETWEEN '" & fromDate & "' AND '" & toDate & "') "
                                     Else
@@ -370,7 +370,7 @@ Partial Public Class swglobals
                                         Where &= ") "
                                     End If
                                 Else
-                                    Where &= somethingelse & "(p_results.test_name = '" & myListViewItem.SubItems(0).Text & "' AND convert(float, p_results.test_result_value) " & myListViewItem.SubItems(1).Text & " " & myListViewItem.SubItems(2).Text
+                                    Where &= labSeparator & "(p_results.test_name = '" & myListViewItem.SubItems(0).Text & "' AND convert(float, p_results.test_result_value) " & myListViewItem.SubItems(1).Text & " " & myListViewItem.SubItems(2).Text
                                     If includeDates <> Nothing Then
                                         Where &= " AND p_results.test_date BETWEEN '" & fromDate & "' AND '" & toDate & "') "
                                     Else

@@ -11,12 +11,12 @@ Partial Public Class swglobals
         Dim objEx As Exception
         Dim sSQL As String
         Dim sFileName As String
-        Dim dbTest As SelectSomething
+        Dim picker As SelectSomething
         ' With no provider given, the picker dialog runs and its choice is read from
         ' gTempInteger1. A result of 0 returns with the ByRef arguments untouched.
         If ProviderId = 0 Then
-            dbTest = New SelectSomething(5)
-            dbTest.ShowDialog()
+            picker = New SelectSomething(5)
+            picker.ShowDialog()
             ProviderId = gTempInteger1
         End If
         If ProviderId = 0 Then Exit Sub

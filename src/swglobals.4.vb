@@ -95,8 +95,8 @@ Partial Public Class swglobals
         Dim arAppendToURL As ArrayList
         Dim arEduId As ArrayList
         Dim nEducId As Integer
-        Dim sDenominator As String = ""
-        Dim sNumerator As String = ""
+        Dim sAppendToUrl As String = ""
+        Dim sLoincCode As String = ""
         Dim sHistorySQL As String
         Dim sDescr As String = ""
         Dim nKey As Integer
@@ -124,7 +124,7 @@ Partial Public Class swglobals
         ' throws.
         sPage = arLaunchPath.Item(0)
 
-        sDenominator = arAppendToURL.Item(0)
+        sAppendToUrl = arAppendToURL.Item(0)
         nEducId = arEduId.Item(0)
 
 
@@ -165,19 +165,19 @@ Partial Public Class swglobals
                     sPage = sPage + "?mainSearchCriteria.v.cs=2.16.840.1.113883.6.1&mainSearchCriteria.v.c="
 
                     Try
-                        sNumerator = fg(fg.RowSel, "loinc_code")
+                        sLoincCode = fg(fg.RowSel, "loinc_code")
                     Catch
-                        sNumerator = fg(fg.RowSel, "code")
+                        sLoincCode = fg(fg.RowSel, "code")
 
                     End Try
-                    sPage = sPage + sNumerator
-                    sDescr = "LOINC: " & sNumerator
+                    sPage = sPage + sLoincCode
+                    sDescr = "LOINC: " & sLoincCode
                 End If
             End If
 
             ' The stored suffix goes after the code, so it must begin with its own separator.
-            If sDenominator <> "" Then
-                sPage = sPage + sDenominator
+            If sAppendToUrl <> "" Then
+                sPage = sPage + sAppendToUrl
             End If
             ' The history row is written only after the page starts. If Start throws, nothing is
             ' logged.
@@ -196,7 +196,7 @@ Partial Public Class swglobals
         End If
 
         sPage = ""
-        sDenominator = ""
+        sAppendToUrl = ""
     End Sub 'LaunchMedline
 
     Public Shared Sub GetImagesForInfoIcon(ByRef fg As C1.Win.C1FlexGrid.C1FlexGrid)
@@ -383,10 +383,10 @@ Partial Public Class swglobals
 
         ' UTC minus local; subtracting it from the NTP time turns UTC into local time. Example: at
         ' UTC-5 this is +5 hours.
-        Dim currentDateI As TimeSpan = Now.ToUniversalTime() - Now.ToLocalTime()
+        Dim utcOffset As TimeSpan = Now.ToUniversalTime() - Now.ToLocalTime()
 
         ' The round trip through a string drops fractions of a second.
-        Dim nistTimeS As DateTime = CDate(getTime("time-b.nist.gov", tickspersecond, epoch).Subtract(currentDateI).ToString("MM/dd/yyyy HH:mm:ss"))
+        Dim nistTimeS As DateTime = CDate(getTime("time-b.nist.gov", tickspersecond, epoch).Subtract(utcOffset).ToString("MM/dd/yyyy HH:mm:ss"))
 
         tsDifference = CDate(local) - nistTimeS
         ' The tolerance is ±4 milliseconds.

@@ -289,7 +289,7 @@ Partial Public Class swglobals
         Dim monthdiff As Integer
         Dim birthday As Long
         Dim callday As Long
-        Dim dayweeks As Decimal
+        Dim fractionalYears As Decimal
         Dim years As Integer
 
         If AsOf = #1/1/1700# Then AsOf = Now
@@ -306,9 +306,9 @@ Partial Public Class swglobals
         ' DateDiff counts month boundaries crossed. For someone born on the 15th and checked
         ' on the 10th of the same month 40 years later, that is 480 months, or 40 years, and
         ' the same-month check below takes it to 39.
-        dayweeks = monthdiff / 12                  'Getting the number of years
+        fractionalYears = monthdiff / 12                  'Getting the number of years
 
-        years = Math.Floor(dayweeks)             'Dropping the decimal portion
+        years = Math.Floor(fractionalYears)             'Dropping the decimal portion
 
         If birthmonth = callmonth Then
             If callday < birthday Then
