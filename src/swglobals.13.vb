@@ -251,7 +251,7 @@ Partial Public Class swglobals
 
     Public Shared Function SetParentCurrentTab(ByVal frm As Form) As Boolean
 
-        SetParent(frm.Handle, CType(gMdiMainTab.SelectedTab, Control).Handle)
+        SetParent(frm.Handle, gMdiMainTab.SelectedTab.Handle)
         ' Always returns False.
         Return False
 
@@ -271,19 +271,19 @@ Partial Public Class swglobals
     ''' </summary>
     Public Shared Function CenterWindowInTab(ByVal frmChild As Form, ByVal tabPage As C1DockingTabPage) As Boolean
 
-        Dim ua As New Point
+        Dim center As New Point
         'get the height and width of the tab control.  have to do this method if we are calling from other tabPages  
 
-        SetParent(frmChild.Handle, CType(tabPage, Control).Handle)
+        SetParent(frmChild.Handle, tabPage.Handle)
         ' Each call adds another FormClosed handler to the same form.
         AddHandler frmChild.FormClosed, AddressOf FormClosedOnTabPage
         ' Centres the form and lifts it 40 pixels, never above the top. For example, an 800x600
         ' tab and a 400x300 form give X 200 and Y 110.
-        ua.X = CInt(CType(tabPage, Control).ClientRectangle.Width / 2 - frmChild.Size.Width / 2)
-        ua.Y = CInt(CType(tabPage, Control).ClientRectangle.Height / 2 - frmChild.Size.Height / 2 - 40)
-        If ua.Y < 0 Then ua.Y = 0
+        center.X = CInt(tabPage.ClientRectangle.Width / 2 - frmChild.Size.Width / 2)
+        center.Y = CInt(tabPage.ClientRectangle.Height / 2 - frmChild.Size.Height / 2 - 40)
+        If center.Y < 0 Then center.Y = 0
         frmChild.StartPosition = FormStartPosition.Manual
-        frmChild.Location = ua
+        frmChild.Location = center
         frmChild.BringToFront()
         ControlAddedToTabPageB(frmChild, tabPage)
         Return True
@@ -416,7 +416,7 @@ Partial Public Class swglobals
         ' Labels on the tab page are not tracked.
         If TypeOf (CType(e, ControlEventArgs).Control) Is Label Then Exit Sub
 
-        Dim tagTab As C1DockingTabPage = New C1DockingTabPage
+        Dim tagTab As C1DockingTabPage
 
         'if the control is a form then we can do something with it..
         If TypeOf (CType(e, ControlEventArgs).Control) Is Form Then
@@ -436,7 +436,7 @@ Partial Public Class swglobals
 
             ' Tag is reassigned after the lists change, so the page holds the updated record.
             tagTabInfo.OpenForms.Add(frm)
-            tagTabInfo.OpenFormsType.Add(CType(CType(e, ControlEventArgs).Control, Control).Name)
+            tagTabInfo.OpenFormsType.Add(CType(e, ControlEventArgs).Control.Name)
             tagTab.Tag = tagTabInfo
 
         End If
@@ -456,8 +456,7 @@ Partial Public Class swglobals
         Dim tagTabInfo As New structPatientEnvironmentVariables
 
         If TypeOf (CType(e, ControlEventArgs).Control) Is Label Then Exit Sub
-        Dim tagTab As C1DockingTabPage = New C1DockingTabPage
-        tagTab = CType(sender, C1DockingTabPage)
+        Dim tagTab As C1DockingTabPage = CType(sender, C1DockingTabPage)
 
         tagTabInfo = CType(tagTab.Tag, structPatientEnvironmentVariables)
 
@@ -529,7 +528,7 @@ Partial Public Class swglobals
             End If
 
             tagTabInfo.OpenForms.Add(frmChild)
-            tagTabInfo.OpenFormsType.Add(CType(frmChild, Control).Name)
+            tagTabInfo.OpenFormsType.Add(frmChild.Name)
             tabPage.Tag = tagTabInfo
 
         End If
