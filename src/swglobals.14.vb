@@ -204,7 +204,7 @@ Partial Public Class swglobals
         sql += " order by a.payment_dt "
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sql)
 
-        Dim AmountPaid As Decimal, InsPayNumber As Decimal, AdjwoNumber As Decimal, InsPayWo As Decimal
+        Dim UnitAmount As Decimal, InsPayNumber As Decimal, AdjwoNumber As Decimal, InsPayWo As Decimal
         Dim TaxRate As Decimal, TaxCharged As Decimal, Units As Integer
         Dim AmtOwed As Decimal = 0, AmtPaid As Decimal = 0, InsAmtOwed As Decimal = 0, PatAmtOwed As Decimal = 0
         Dim tmpDate As Date
@@ -229,7 +229,7 @@ Partial Public Class swglobals
                         End If
                     Else
                         Units = intNullToEmpty(dr("units"))
-                        AmountPaid = decNullToZero(dr("amt"))
+                        UnitAmount = decNullToZero(dr("amt"))
                         InsPayNumber = decNullToZero(dr("ins_payments"))
                         AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
                         InsPayWo = decNullToZero(dr("writeoff"))
@@ -237,7 +237,7 @@ Partial Public Class swglobals
                             ' tax_rate is a percent, so 2 units at 10.00 with a rate of 8.25 gives
                             ' 1.65. Math.Round defaults to banker's rounding, so 0.125 becomes
                             ' 0.12.
-                            TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
+                            TaxCharged = Math.Round(Units * UnitAmount * TaxRate, 2)
                         Else
                             TaxCharged = 0
                         End If
@@ -248,9 +248,9 @@ Partial Public Class swglobals
                                 ' The net owed per charge line is units times amount plus tax,
                                 ' less insurance payments, adjustments and writeoff: 2 x 50.00 + 0
                                 ' - 60.00 - 10.00 - 0 = 30.00.
-                                AmtOwed = AmtOwed + (Units * AmountPaid) + TaxCharged
+                                AmtOwed = AmtOwed + (Units * UnitAmount) + TaxCharged
                                 AmtOwed = AmtOwed - InsPayNumber - AdjwoNumber - InsPayWo
-                                TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                                TotalCharged = TotalCharged + (Units * UnitAmount) + TaxCharged
                                 TotalCharged = TotalCharged - InsPayNumber - AdjwoNumber - InsPayWo
                             End If
                         End If
@@ -295,18 +295,18 @@ Partial Public Class swglobals
                         End If
                     Else
                         Units = intNullToEmpty(dr("units"))
-                        AmountPaid = decNullToZero(dr("amt"))
+                        UnitAmount = decNullToZero(dr("amt"))
                         InsPayNumber = decNullToZero(dr("ins_payments"))
                         AdjwoNumber = decNullToZero(dr("adjust_writeoff"))
                         InsPayWo = decNullToZero(dr("writeoff"))
                         If sNullToEmpty(dr("taxable")) = "Y" Then
-                            TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
+                            TaxCharged = Math.Round(Units * UnitAmount * TaxRate, 2)
                         Else
                             TaxCharged = 0
                         End If
                         If sNullToEmpty(dr("reversed")) = "" And (sNullToEmpty(dr("original")) = "Y" Or sNullToEmpty(dr("original")) = "") Then
                             If sNullToEmpty(dr("returned")) <> "Y" Then
-                                TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                                TotalCharged = TotalCharged + (Units * UnitAmount) + TaxCharged
                                 TotalCharged = TotalCharged - InsPayNumber - AdjwoNumber - InsPayWo
                             End If
                         End If
@@ -366,7 +366,7 @@ Partial Public Class swglobals
         sql &= " where a.patient_id = " & PatientId.ToString & " and a.reversed is null "
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sql)
 
-        Dim AmountPaid As Decimal, TaxRate As Decimal, TaxCharged As Decimal, Units As Integer
+        Dim UnitAmount As Decimal, TaxRate As Decimal, TaxCharged As Decimal, Units As Integer
         Dim AmtOwed As Decimal = 0, TotalCharged As Decimal = 0, TotalPaid As Decimal = 0
 
         Try
@@ -381,9 +381,9 @@ Partial Public Class swglobals
                         End If
                     Else
                         Units = intNullToEmpty(dr("units"))
-                        AmountPaid = decNullToZero(dr("amt"))
+                        UnitAmount = decNullToZero(dr("amt"))
                         If sNullToEmpty(dr("taxable")) = "Y" Then
-                            TaxCharged = Math.Round(Units * AmountPaid * TaxRate, 2)
+                            TaxCharged = Math.Round(Units * UnitAmount * TaxRate, 2)
                         Else
                             TaxCharged = 0
                         End If
@@ -393,7 +393,7 @@ Partial Public Class swglobals
                             If sNullToEmpty(dr("returned")) <> "Y" Then
                                 ' Unlike CalculateCurrentBalance, insurance payments, adjustments
                                 ' and writeoffs are not subtracted here.
-                                TotalCharged = TotalCharged + (Units * AmountPaid) + TaxCharged
+                                TotalCharged = TotalCharged + (Units * UnitAmount) + TaxCharged
                             End If
                         End If
                     End If
