@@ -45,7 +45,7 @@ Partial Public Class swglobals
                 Return p.SubItems(3).Text
             End If
         Next
-        Return CBool(False)
+        Return "False"
     End Function
 #Region "Function Catalog"
     'PARTIAL CLASS
