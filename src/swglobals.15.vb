@@ -29,9 +29,7 @@ Partial Public Class swglobals
 
 
         Dim Balance As Decimal = 0
-        Dim Results As Integer
         Dim Reader As SqlDataReader = Nothing
-        Dim CPTCodeId As Integer
         Dim Units As Integer
         Dim Charge As Decimal
         Dim Pmts As Decimal
@@ -40,7 +38,6 @@ Partial Public Class swglobals
         Dim TaxRate As Decimal
         Dim Tax As Decimal
         Dim Sql As String
-        Dim SelectStmt As String = ""
 
 		
         Sql = "select a.payment_dt, cpt_code, alternate_code, c.description, b.amt, b.units, a.payment_id, a.case_id, " & _
@@ -203,10 +200,8 @@ Partial Public Class swglobals
 
     Public Shared Function GetMedications(ByVal PatientId As Integer, ByVal visitId As Integer, ByVal RptType As String) As String
         Dim Sql As String
-        Dim Rslts As Integer
         Dim Reader As SqlDataReader = Nothing
 
-        Rslts = 0
         Dim VisitDate As Date
 
         Dim med_str As String = ""
@@ -310,10 +305,8 @@ Partial Public Class swglobals
 
     Public Shared Function GetAllergies(ByVal PatientId As Integer, ByVal visitId As Integer, ByVal RptType As String) As String
         Dim Sql As String
-        Dim Rslts As Integer
         Dim Reader As SqlDataReader = Nothing
 
-        Rslts = 0
         Dim VisitDate As Date
 
         Dim med_str As String = ""

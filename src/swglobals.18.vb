@@ -233,7 +233,7 @@ Partial Public Class swglobals
                                                              ByVal AdjustAmt As Decimal)
         Dim sSQL As String
         Dim rstUnusedAmts As SqlDataReader
-        Dim decUnpaidRespAdjustAmt, decUnusedPaymentAmt, decPatOrigBalAmt, decAdjustAmt As Decimal
+        Dim decUnpaidRespAdjustAmt, decUnusedPaymentAmt, decAdjustAmt As Decimal
         Dim nPatInsPaymentId, nPatInsDetailId, nInsurancePaymentDistribId As Integer
 
         sSQL = "select pat_due_amt, pat_balance "
